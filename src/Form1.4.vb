@@ -1,0 +1,583 @@
+Option Compare Text
+Option Explicit On
+Imports System.IO
+Imports System.Drawing
+Imports System.Math
+Imports Microsoft.VisualBasic.FileIO.FileSystem
+Imports System.Drawing.Imaging
+
+Partial Public Class Form1
+    Inherits System.Windows.Forms.Form
+
+    Public Const RST0 As Integer = &HD0
+    Public DNGRow As Integer
+    Public DNGsubrow As Integer
+    Public DNGCol As Integer
+    Public DNGTileX As Integer
+    Public DNGTileY As Integer
+    Public DNGWhite As Integer
+    Public nCFA(,) As Byte
+    Public bitsLeft As Integer
+    Public IFDs As Collection
+
+    Private nFileBytes() As Byte
+    Private nNewSubFileType As Short
+    Private nPhotometricInterpretation As UShort
+    Private nCompression As UShort
+    Private nStripOffsets() As ULong
+    Private nBitsPerSample() As UShort
+    Private nSamplesPerPixel As UShort
+    Private nTileOffsets() As ULong
+
+    Sub SetDefaultIFDEntries()
+        nPhotometricInterpretation = CUShort(0)
+        DNGWhite = 65535
+        nCompression = CUShort(1)
+    End Sub
+
+    Sub LoadTiffInformation(ByRef Item As HDRFile)
+        Dim Temp1 As ULong, H As Double, S As Double, L As Double
+        Dim sInput As String = Item.InputFile
+        nFileBytes = Microsoft.VisualBasic.FileIO.FileSystem.ReadAllBytes(sInput)
+        nPointer = 0
+        sByteOrder = GetString(2)
+        GetUShort(True)
+        Temp1 = GetULong(True)
+        nPointer = Temp1
+
+        nNewSubFileType = -1
+        IFDs = New Collection
+        While (nNewSubFileType = -1) Or (nNewSubFileType <> 0 And IFDs.Count > 0)
+            ReadIFDEntries(Item)
+            If Not nNewSubFileType = 0 Then
+                nPointer = CLng(IFDs.Item(1))
+                IFDs.Remove(1)
+            End If
+        End While
+
+        If nOriginalWidth < 0 OrElse nOriginalHeight < 0 Then GoTo DecodeFailed
+        FullImageData.Resize(nOriginalWidth, nOriginalHeight)
+        FullImageData.ResizeRGB()
+
+        nPointer = CLng(nStripOffsets(0))
+
+        ProgressLabel.Text = "Decoding additional 48-bit image data... "
+        ProgressLabel.Invalidate()
+        If m_BitmapData Is Nothing Then
+            Application.DoEvents()
+        End If
+
+        If nCompression = 1 Then
+            If nBitsPerSample(0) = 16 Then
+                For i = 0 To FullImageData.PixCount - 1
+                    FullImageData.pixRGB(i).R = GetUShort(True)
+                    FullImageData.pixRGB(i).G = GetUShort(True)
+                    FullImageData.pixRGB(i).B = GetUShort(True)
+                    If nSamplesPerPixel = 4 Then
+                        GetUShort(True)
+                    End If
+                Next
+            Else
+                For i = 0 To FullImageData.PixCount - 1
+                    FullImageData.pixRGB(i).R = CUShort(256 * GetUByte())
+                    FullImageData.pixRGB(i).G = CUShort(256 * GetUByte())
+                    FullImageData.pixRGB(i).B = CUShort(256 * GetUByte())
+                    If nSamplesPerPixel = 4 Then
+                        GetUByte()
+                    End If
+                Next
+            End If
+        ElseIf nCompression = 7 Then
+            DNGTileX = 0
+            DNGTileY = 0
+
+            If nTileWidth <= 0 OrElse nTileLength <= 0 Then GoTo DecodeFailed
+            If nTiles > 0 AndAlso (nTileOffsets Is Nothing OrElse nTiles > nTileOffsets.Length) Then GoTo DecodeFailed
+
+            Dim TilesAcross As Integer = (nOriginalWidth + nTileWidth - 1) \ nTileWidth
+            Dim TilesDown As Integer = (nOriginalHeight + nTileLength - 1) \ nTileLength
+
+            For i = 0 To nTiles - 1
+                If nTileOffsets(i) >= CULng(nFileBytes.Length) Then GoTo DecodeFailed
+                nPointer = CLng(nTileOffsets(i))
+                Dim di As New DecompressInfo
+                If Not GetSoi(di) Then GoTo DecodeFailed
+                Dim marker As Integer = CInt(ProcessTables(di))
+                Select Case marker
+                    Case 256
+                        GoTo DecodeFailed
+                    Case &HC0, &HC1, &HC3
+                        GetSof(di)
+                    Case &HC2
+                        GoTo DecodeFailed
+                    Case Else
+                        GoTo DecodeFailed
+                End Select
+                If ReadScanHeader(di) < 0 Then GoTo DecodeFailed
+                If DecoderStructInit(di) < 0 Then GoTo DecodeFailed
+                If HuffDecoderInit(di) < 0 Then GoTo DecodeFailed
+                DNGRow = DNGTileY * nTileLength
+                DNGCol = DNGTileX * nTileWidth
+                DNGsubrow = 0
+                If DecodeImage(di) <> 0 Then GoTo DecodeFailed
+
+                DNGTileX = DNGTileX + 1
+                If DNGTileX >= TilesAcross Then DNGTileX = 0 : DNGTileY = DNGTileY + 1
+            Next
+
+            If bIsDNG Then
+                Dim Temp As Double
+                For j = 0 To FullImageData.W - 1
+                    For k = 0 To FullImageData.H - 1
+                        Temp1 = CULng((k * FullImageData.W) + j)
+                        With FullImageData
+                            Temp = cap(CSng((.pixRGB(Temp1).R - Tiff.nBlackLevel(j Mod 2, k Mod 2)) / DNGWhite * &HFFFFL), 0, &HFFFF, False)
+                            .pixRGB(Temp1).R = 0
+                            .pixRGB(Temp1).G = 0
+                            .pixRGB(Temp1).B = 0
+                            Select Case nCFA(j Mod 2, k Mod 2)
+                                Case 0
+                                    .pixRGB(Temp1).R = CUShort(Temp)
+                                Case 1
+                                    .pixRGB(Temp1).G = CUShort(Temp)
+                                Case 2
+                                    .pixRGB(Temp1).B = CUShort(Temp)
+                            End Select
+                        End With
+                    Next
+                Next
+
+                Dim bCCM As Boolean = False
+                If Tiff.sCameraCalibrationSignature = Tiff.sProfileCalibrationSignature Then bCCM = True
+
+                ' Normalise and convert As Shot Neutral coordinates to xyY
+                Dim ASX As Double = Tiff.nAsShotNeutral(0) * -0.14282 + Tiff.nAsShotNeutral(1) * 1.55924 + Tiff.nAsShotNeutral(2) * -0.95641
+                Dim ASY As Double = Tiff.nAsShotNeutral(0) * -0.32466 + Tiff.nAsShotNeutral(1) * 1.57837 + Tiff.nAsShotNeutral(2) * -0.73192
+                Dim ASZ As Double = Tiff.nAsShotNeutral(0) * -0.68202 + Tiff.nAsShotNeutral(1) * 0.77073 + Tiff.nAsShotNeutral(2) * 0.56332
+
+                Dim ASxChrom As Double = ASX / (ASX + ASY + ASZ)
+                Dim ASyChrom As Double = ASY / (ASX + ASY + ASZ)
+
+                Dim CCT As Double = (ASxChrom - 0.332) / (0.1858 - ASyChrom)
+                Dim Stim As Double = 449 * CCT ^ 3 + 3525 * CCT ^ 2 + 6823.3 * CCT + 5520.33
+
+                Dim CCT1 As Double = 2865
+                Dim CCT2 As Double = 6500
+                If Tiff.nCalibrationIlluminant1 = Tiff.LightSource.StandardLightA Then CCT1 = 2865
+                If Tiff.nCalibrationIlluminant1 = Tiff.LightSource.StandardLightB Then CCT1 = 4874
+                If Tiff.nCalibrationIlluminant1 = Tiff.LightSource.StandardLightC Then CCT1 = 6774
+                If Tiff.nCalibrationIlluminant1 = Tiff.LightSource.D55 Then CCT1 = 5500
+                If Tiff.nCalibrationIlluminant1 = Tiff.LightSource.D65 Then CCT1 = 6500
+                If Tiff.nCalibrationIlluminant1 = Tiff.LightSource.D75 Then CCT1 = 7500
+                If Tiff.nCalibrationIlluminant1 = Tiff.LightSource.D50 Then CCT1 = 5000
+                If Tiff.nCalibrationIlluminant2 = Tiff.LightSource.StandardLightA Then CCT2 = 2865
+                If Tiff.nCalibrationIlluminant2 = Tiff.LightSource.StandardLightB Then CCT2 = 4874
+                If Tiff.nCalibrationIlluminant2 = Tiff.LightSource.StandardLightC Then CCT2 = 6774
+                If Tiff.nCalibrationIlluminant2 = Tiff.LightSource.D55 Then CCT2 = 5500
+                If Tiff.nCalibrationIlluminant2 = Tiff.LightSource.D65 Then CCT2 = 6500
+                If Tiff.nCalibrationIlluminant2 = Tiff.LightSource.D75 Then CCT2 = 7500
+                If Tiff.nCalibrationIlluminant2 = Tiff.LightSource.D50 Then CCT2 = 5000
+
+                Dim k1 As Double = cap(CSng((1 / Stim - 1 / CCT1) / (1 / CCT2 - 1 / CCT1)), 0, 1, False)
+
+                ' Interpolate between the two sets of colour and calibration matrices
+                Dim ColorMatrix(3, 3) As Double
+                Dim CalibrationMatrix(3, 3) As Double
+                Dim ForwardMatrix(3, 3) As Double
+                For i = 0 To 2
+                    For j = 0 To 2
+                        ColorMatrix(i, j) = Tiff.nColourMatrix1(i, j) * (1 - k1) + Tiff.nColourMatrix2(i, j) * k1
+                    Next
+                Next
+                For i = 0 To 2
+                    For j = 0 To 2
+                        CalibrationMatrix(i, j) = Tiff.nCalibrationMatrix1(i, j) * (1 - k1) + Tiff.nCalibrationMatrix2(i, j) * k1
+                    Next
+                Next
+                For i = 0 To 2
+                    For j = 0 To 2
+                        ForwardMatrix(i, j) = Tiff.nForwardMatrix1(i, j) * (1 - k1) + Tiff.nForwardMatrix2(i, j) * k1
+                    Next
+                Next
+
+                Dim AnalogueBalanceMatrix(3, 3) As Double
+                For i = 0 To 2
+                    AnalogueBalanceMatrix(i, i) = Tiff.nAnalogueBalance(i)
+                Next
+
+                Dim Identity(3, 3) As Double : Dim Product(3, 3) As Double
+                For i = 0 To 2
+                    For j = 0 To 2
+                        For k = 0 To 2
+                            Product(i, j) = Product(i, j) + AnalogueBalanceMatrix(i, k) * CalibrationMatrix(k, j)
+                        Next
+                    Next
+                Next
+
+                For i = 0 To 2
+                    For j = 0 To 2
+                        For k = 0 To 2
+                            Identity(i, j) = Identity(i, j) + Product(i, k) * ColorMatrix(k, j)
+                        Next
+                    Next
+                Next
+
+                Dim AsShotNeutral2(3) As Double
+                For i = 0 To 2
+                    For j = 0 To 2
+                        AsShotNeutral2(i) = AsShotNeutral2(i) + Identity(i, j) * Tiff.nAsShotNeutral(j)
+                    Next
+                Next
+
+                Dim CameraNeutral(3) As Double
+
+                Dim ProductInverse(3, 3) As Double
+                pseudoinverse(Product, ProductInverse, 3)
+
+                For i = 0 To 2
+                    For j = 0 To 2
+                        CameraNeutral(i) = CameraNeutral(i) + ProductInverse(i, j) * Tiff.nAsShotNeutral(j)
+                    Next
+                Next
+
+                Dim CameraNeutralMatrix(3, 3) As Double
+                For i = 0 To 2
+                    CameraNeutralMatrix(i, i) = CameraNeutral(i)
+                Next
+
+                Dim inv(3, 3) As Double
+                pseudoinverse(CameraNeutralMatrix, inv, 3)
+
+                ' Calculate XYZD50 to RGB matrix
+                Dim Identity3(3, 3) As Double
+                For i = 0 To 2
+                    For j = 0 To 2
+                        For k = 0 To 2
+                            Identity3(i, j) = Identity3(i, j) + ForwardMatrix(i, k) * inv(k, j)
+                        Next
+                    Next
+                Next
+
+                Dim XYZtoProPhotoRGB(3, 3) As Double
+                For i = 0 To 2
+                    For j = 0 To 2
+                        For k = 0 To 2
+                            XYZtoProPhotoRGB(i, j) = XYZtoProPhotoRGB(i, j) + Identity3(i, k) * ProductInverse(k, j)
+                        Next
+                    Next
+                Next
+
+                Dim Product1(4, 3) As Double
+
+                Dim mInverse(3, 3) As Double
+                pseudoinverse(Identity, mInverse, 3)
+
+                ' Demosaic using bilinear interpolation
+                Dim PixelCount As Double
+                For j = 0 To FullImageData.W - 1
+                    For k = 0 To FullImageData.H - 1
+                        PixelCount = 0
+                        Dim Ravg As Double
+                        Ravg = 0
+                        If nCFA(j Mod 2, k Mod 2) <> 0 Then
+                            ' Red channel
+                            For m = -1 To 1
+                                For n = -1 To 1
+                                    If nCFA((j + m + 2) Mod 2, (k + n + 2) Mod 2) = 0 Then
+                                        If j + m >= 0 Then
+                                            If k + n >= 0 Then
+                                                If j + m < FullImageData.W Then
+                                                    If k + n < FullImageData.H Then
+                                                        Ravg = Ravg + FullImageData.pixRGB(((k + n) * FullImageData.W) + (j + m)).R
+                                                        PixelCount = PixelCount + 1
+                                                    End If
+                                                End If
+                                            End If
+                                        End If
+                                    End If
+                                Next
+                            Next
+                            FullImageData.pixRGB((k * FullImageData.W) + j).R = CUShort(Ravg / PixelCount)
+                        End If
+                        PixelCount = 0
+                        Dim ByAvg As Double
+                        ByAvg = 0
+                        If nCFA(j Mod 2, k Mod 2) <> 1 Then
+                            ' Green channel
+                            For m = -1 To 1
+                                For n = -1 To 1
+                                    If nCFA((j + m + 2) Mod 2, (k + n + 2) Mod 2) = 1 Then
+                                        If j + m >= 0 Then
+                                            If k + n >= 0 Then
+                                                If j + m < FullImageData.W Then
+                                                    If k + n < FullImageData.H Then
+                                                        ByAvg = ByAvg + FullImageData.pixRGB(((k + n) * FullImageData.W) + (j + m)).G
+                                                        PixelCount = PixelCount + 1
+                                                    End If
+                                                End If
+                                            End If
+                                        End If
+                                    End If
+                                Next
+                            Next
+                            FullImageData.pixRGB((k * FullImageData.W) + j).G = CUShort(ByAvg / PixelCount)
+                        End If
+                        PixelCount = 0
+                        Dim Bavg As Double
+                        Bavg = 0
+                        If nCFA(j Mod 2, k Mod 2) <> 2 Then
+                            ' Blue channel
+                            For m = -1 To 1
+                                For n = -1 To 1
+                                    If nCFA((j + m + 2) Mod 2, (k + n + 2) Mod 2) = 2 Then
+                                        If j + m >= 0 Then
+                                            If k + n >= 0 Then
+                                                If j + m < FullImageData.W Then
+                                                    If k + n < FullImageData.H Then
+                                                        Bavg = Bavg + FullImageData.pixRGB(((k + n) * FullImageData.W) + (j + m)).B
+                                                        PixelCount = PixelCount + 1
+                                                    End If
+                                                End If
+                                            End If
+                                        End If
+                                    End If
+                                Next
+                            Next
+                            FullImageData.pixRGB((k * FullImageData.W) + j).B = CUShort(Bavg / PixelCount)
+                        End If
+                    Next
+                Next
+
+                Dim LookTable(2, 2, 2, 3) As Double
+                Dim HueIndex(2) As Integer
+                Dim SatIndex(2) As Integer
+                Dim ValIndex(2) As Integer
+
+                Dim Input1(3) As Double : Dim Input2(3) As Double : Dim Input3(3) As Double : Dim Output(3) As Double : Dim Output2(3) As Double
+                Dim delta As Double = 0
+                Dim index As ULong
+                Dim LookIndex As Integer
+
+                If FullImageData.PixCount > 0 Then
+                    If Tiff.nHueDims <= 0 OrElse Tiff.nSatDims <= 0 OrElse Tiff.nValDims <= 0 Then GoTo DecodeFailed
+                    If Tiff.nProfileLookTableData Is Nothing Then GoTo DecodeFailed
+                    If CLng(Tiff.nHueDims) * CLng(Tiff.nSatDims) * CLng(Tiff.nValDims) * 3L > CLng(UBound(Tiff.nProfileLookTableData)) + 1L Then GoTo DecodeFailed
+                End If
+
+                For index = 0 To CULng(FullImageData.PixCount - 1)
+                    With FullImageData
+                        Input1(0) = .pixRGB(index).R / 256
+                        Input1(1) = .pixRGB(index).G / 256
+                        Input1(2) = .pixRGB(index).B / 256
+                    End With
+                    Input2(0) = Input1(0) * XYZtoProPhotoRGB(0, 0) + Input1(1) * XYZtoProPhotoRGB(0, 1) + Input1(2) * XYZtoProPhotoRGB(0, 2)
+                    Input2(1) = Input1(0) * XYZtoProPhotoRGB(1, 0) + Input1(1) * XYZtoProPhotoRGB(1, 1) + Input1(2) * XYZtoProPhotoRGB(1, 2)
+                    Input2(2) = Input1(0) * XYZtoProPhotoRGB(2, 0) + Input1(1) * XYZtoProPhotoRGB(2, 1) + Input1(2) * XYZtoProPhotoRGB(2, 2)
+                    Output(0) = Input2(0) * 1.3459433009 + Input2(1) * -0.5445988695 + Input2(2) * 0
+                    Output(1) = Input2(0) * -0.2556075093 + Input2(1) * 1.5081673177 + Input2(2) * 0
+                    Output(2) = Input2(0) * -0.0511117659 + Input2(1) * 0.0205351416 + Input2(2) * 1.2118127507
+
+                    ' Convert ProPhoto RGB to HSL
+                    RGBtoHSL(cap(CSng(Output(0) / 255), 0, 1, False), cap(CSng(Output(1) / 255), 0, 1, False), cap(CSng(Output(2) / 255), 0, 1, False), H, S, L)
+
+                    HueIndex(0) = CInt(Floor(H / 360 * Tiff.nHueDims) Mod Tiff.nHueDims)
+                    HueIndex(1) = CInt((HueIndex(0) + 1) Mod Tiff.nHueDims)
+                    SatIndex(0) = CInt(cap(CSng(S * Tiff.nSatDims), 0, Tiff.nSatDims - 1, False))
+                    SatIndex(1) = CInt(cap(CSng(SatIndex(0) + 1), 0, Tiff.nSatDims - 1, False))
+                    ValIndex(0) = CInt(cap(CSng(L * Tiff.nValDims), 0, Tiff.nValDims - 1, False))
+                    ValIndex(1) = CInt(cap(CSng(ValIndex(0) + 1), 0, Tiff.nValDims - 1, False))
+
+                    Dim LookTablePCs(2, 2, 2, 3) As Double
+                    For i = 0 To 1
+                        For j = 0 To 1
+                            For k = 0 To 1
+                                For c = 0 To 2
+                                    LookIndex = CInt((ValIndex(k) * Tiff.nSatDims * Tiff.nHueDims + HueIndex(i) * Tiff.nSatDims + SatIndex(j)) * 3 + c)
+                                    LookTablePCs(i, j, k, c) = Tiff.nProfileLookTableData(LookIndex)
+                                Next
+                            Next
+                        Next
+                    Next
+
+                    Dim hueDelta As Double = H / 360 * Tiff.nHueDims - Floor(H / 360 * Tiff.nHueDims)
+                    Dim satDelta As Double = S * Tiff.nSatDims - Floor(S * Tiff.nSatDims)
+                    Dim valDelta As Double = L * Tiff.nValDims - Floor(L * Tiff.nValDims)
+
+                    Dim hueShift As Double = 0
+                    For j = 0 To 1
+                        For k = 0 To 1
+                            Dim diff As Double = LookTablePCs(0, j, k, 0) + (LookTablePCs(1, j, k, 0) - LookTablePCs(0, j, k, 0)) * hueDelta
+                            hueShift += diff / 4
+                        Next
+                    Next
+
+                    Dim satScale As Double = 0
+                    For i = 0 To 1
+                        For k = 0 To 1
+                            Dim diff As Double = LookTablePCs(i, 0, k, 1) + (LookTablePCs(i, 1, k, 1) - LookTablePCs(i, 0, k, 1)) * satDelta
+                            satScale += diff / 4
+                        Next
+                    Next
+
+                    Dim valScale As Double = 0
+                    For i = 0 To 1
+                        For j = 0 To 1
+                            Dim diff As Double = LookTablePCs(i, j, 0, 2) + (LookTablePCs(i, j, 1, 2) - LookTablePCs(i, j, 0, 2)) * valDelta
+                            valScale += diff / 4
+                        Next
+                    Next
+
+                    H = H + hueShift
+                    If H < 0 Then H = H + 360
+                    If H > 360 Then H = H - 360
+                    S = cap(CSng(S * satScale), 0, 1, False)
+                    L = cap(CSng(L * valScale), 0, 1, False)
+
+                    ' Convert ProPhoto RGB HSL to RGB
+                    HSLtoRGB(Output(0), Output(1), Output(2), H, S, L)
+
+                    Output(0) = Output(0) * 255 : Output(1) = Output(1) * 255 : Output(2) = Output(2) * 255
+
+                    Input2(0) = Output(0) * 0.797675 + Output(1) * 0.28804 + Output(2) * 0
+                    Input2(1) = Output(0) * 0.135192 + Output(1) * 0.711874 + Output(2) * 0
+                    Input2(2) = Output(0) * 0.0313534 + Output(1) * 0.00086 + Output(2) * 0.82521
+
+                    Output2(0) = Input2(0) * 3.1338561 + Input2(1) * -1.6168667 + Input2(2) * -0.4906146
+                    Output2(1) = Input2(0) * -0.9787684 + Input2(1) * 1.91614154 + Input2(2) * 0.033454
+                    Output2(2) = Input2(0) * 0.0719453 + Input2(1) * -0.2289914 + Input2(2) * 1.4052427
+
+                    ' Convert output from range 0-255 to 0-1
+                    Output2(0) = Output2(0) / 255 : Output2(1) = Output2(1) / 255 : Output2(2) = Output2(2) / 255
+
+                    ' Apply sRGB gamma correction
+                    For i = 0 To 2
+                        If Output2(i) <= 0.0031308 Then
+                            Output2(i) = Output2(i) * 12.92
+                        Else
+                            Output2(i) = 1.055 * (Output2(i) ^ (1 / 2.4)) - 0.055
+                        End If
+                    Next
+
+                    ' Convert sRGB RGB To HSV
+                    RGBtoHSV(Output2(0), Output2(1), Output2(2), H, S, L)
+                    L = L ^ 0.9090909090909091
+
+                    ' Apply adaptive tone-mapping
+                    Dim LL As Double
+                    LL = L
+                    If L > 0.5 Then
+                        LL = 0.5 + (((L - 0.5) * 2) ^ (7 / 8)) * 0.5
+                    ElseIf L < 0.5 Then
+                        LL = 0.5 - (((0.5 - L) * 2) ^ (7 / 8)) * 0.5
+                    End If
+
+                    Dim LdMLdimMLL As Double
+                    LdMLdimMLL = Abs(0.5 - L)
+                    Dim LdMLdimMLLL As Double
+                    LdMLdimMLLL = Abs(0.5 - LL)
+
+                    Dim S1 As Double = cap(CSng(S - S * (LdMLdimMLL - LdMLdimMLLL)), 0, 1, False)
+                    S1 = 1 - ((1 - S1) ^ (9 / 8))
+
+                    ' Convert sRGB HSV To RGB
+                    HSVtoRGB(Output2(0), Output2(1), Output2(2), H, S1, LL)
+
+                    Output2(0) = Output2(0) * nArraySize : Output2(1) = Output2(1) * nArraySize : Output2(2) = Output2(2) * nArraySize
+
+                    With FullImageData.pixRGB(index)
+                        .R = CUShort(cap(Output2(0), 0, nArraySize, False))
+                        .G = CUShort(cap(Output2(1), 0, nArraySize, False))
+                        .B = CUShort(cap(Output2(2), 0, nArraySize, False))
+                    End With
+                Next
+
+            End If
+        Else
+            MsgBox("Compression = " & Trim(Str(nCompression)))
+        End If
+        Exit Sub
+DecodeFailed:
+        MsgBox("Sorry, AutoHDR failed to decode a TIFF/DNG file.")
+    End Sub
+
+    Sub QuickPredict(ByVal col As Integer, ByVal curComp As Integer, ByRef curRowBuf() As MCU, ByRef prevRowBuf() As MCU,
+        ByVal psv As Integer, ByRef predictor As Integer)
+        Dim Ra, Rb, Rc As Integer
+        Rc = prevRowBuf(col - 1).ComponentType(curComp) ' Upper left
+        Ra = curRowBuf(col - 1).ComponentType(curComp) ' Left
+        Rb = prevRowBuf(col).ComponentType(curComp) ' Above
+
+        Select Case psv
+            Case 0
+                predictor = 0
+            Case 1
+                predictor = Ra ' Left
+            Case 2
+                predictor = Rb ' Above
+            Case 3
+                predictor = Rc ' Upper Left
+            Case 4
+                predictor = Ra + Rb - Rc
+            Case 5
+                predictor = Ra + ((Rb - Rc) >> 1)
+            Case 6
+                predictor = Rb + ((Ra - Rc) >> 1)
+            Case 7
+                predictor = (Ra + Rb) >> 1
+            Case Else ' Should never happen
+                predictor = 0
+        End Select
+    End Sub
+
+    Function ProcessRestart(ByRef dcPtr As DecompressInfo) As Integer
+        Dim data As Integer
+        bitsLeft = 0
+        Do While data = 0 ' Repeat if it was a stuffed FF/00
+            Do While data <> 255 ' Get marker type byte, skipping any fill bytes
+                data = GetUByte()
+            Loop
+
+            Do While data = 255 ' Eat any repeated 0xFF fill bytes
+                data = GetUByte()
+            Loop
+        Loop
+        If data <> RST0 + dcPtr.nextRestartNum Then Return -1 ' Something's messed up: need a warm boot
+        ' OK, set up for the new interval
+        dcPtr.restartRowsToGo = dcPtr.restartInRows
+        dcPtr.nextRestartNum = (dcPtr.nextRestartNum + 1) And 7
+        Return 0
+    End Function
+
+    Sub PmPutRow(ByRef RowBuf() As MCU, ByVal numComp As Integer, ByVal numCol As Integer, ByVal Pt As Integer, ByVal Pr As Integer)
+
+        Dim Col As Integer, Pel2 As Integer, Pel1 As Integer
+
+        If numComp = 1 Then
+            For Col = 0 To numCol - 1
+                If Pr > 8 Then
+                    Pel2 = RowBuf(Col).ComponentType(0) << Pt
+                    Pel1 = Pel2 >> 8
+                Else
+                    Pel2 = RowBuf(Col).ComponentType(0) << Pt
+                End If
+            Next
+        Else
+            With FullImageData
+                If DNGRow + DNGsubrow < .H Then
+                    For Col = 0 To numCol - 1
+                        Pel2 = RowBuf(Col).ComponentType(0) << Pt
+                        Pel1 = RowBuf(Col).ComponentType(1) << Pt
+                        If DNGCol + Col * 2 < .W Then
+                            .pixRGB((DNGRow + DNGsubrow) * .W + (DNGCol + Col * 2)).R = CUShort(Pel2)
+                        End If
+                        If DNGCol + Col * 2 + 1 < .W Then
+                            .pixRGB((DNGRow + DNGsubrow) * .W + (DNGCol + Col * 2 + 1)).R = CUShort(Pel1)
+                        End If
+                    Next
+                End If
+            End With
+        End If
+        DNGsubrow = DNGsubrow + 1
+    End Sub
+
+End Class
