@@ -145,9 +145,12 @@ Partial Public Class Form1
         MemToBmp(InputData(0), aOriginalBitmap)
 
         ' Re-attaching the saved items keeps the photo's metadata on the rebuilt bitmap.
+        ' Mono's System.Drawing refuses properties on a bitmap made in memory; the photo then loads without them.
+        On Error Resume Next
         For Each aProp In aColl
             aOriginalBitmap.SetPropertyItem(aProp) 'Restore the missed properties to the bitmap
         Next
+        On Error GoTo 0
         aColl.Clear() 'Reset the collection
 
         ' aNewBitmap is Shared, so the previous one is disposed before it is replaced.

@@ -35,6 +35,221 @@ Partial Public Class Form1
         nCompression = CUShort(1)
     End Sub
 
+    ' Byte readers on nFileBytes and writers on BinaryData at nPointer. bTiffOrder True follows
+    ' sByteOrder ("II" low byte first, "MM" high byte first); False is high byte first, as in JPEG.
+    Function GetUByte() As Byte
+        GetUByte = nFileBytes(nPointer)
+        nPointer += 1
+    End Function
+
+    Function GetUShort(ByVal bTiffOrder As Boolean) As UShort
+        Dim nFirst As UShort = GetUByte(), nSecond As UShort = GetUByte()
+        If bTiffOrder AndAlso sByteOrder = "II" Then Return nFirst Or (nSecond << 8)
+        Return (nFirst << 8) Or nSecond
+    End Function
+
+    Function GetULong(ByVal bTiffOrder As Boolean) As ULong
+        Dim nFirst As ULong = GetUShort(bTiffOrder), nSecond As ULong = GetUShort(bTiffOrder)
+        If bTiffOrder AndAlso sByteOrder = "II" Then Return nFirst Or (nSecond << 16)
+        Return (nFirst << 16) Or nSecond
+    End Function
+
+    Function GetString(ByVal nLength As Integer) As String
+        GetString = System.Text.Encoding.ASCII.GetString(nFileBytes, CInt(nPointer), nLength)
+        nPointer += nLength
+    End Function
+
+    Sub PutUShort(ByVal nValue As UShort)
+        Dim nLow As Byte = CByte(nValue And &HFFUS), nHigh As Byte = CByte(nValue >> 8)
+        BinaryData(nPointer) = If(sByteOrder = "II", nLow, nHigh)
+        BinaryData(nPointer + 1) = If(sByteOrder = "II", nHigh, nLow)
+        nPointer += 2
+    End Sub
+
+    Sub PutULong(ByVal nValue As ULong)
+        Dim nLow As UShort = CUShort(nValue And &HFFFFUL), nHigh As UShort = CUShort((nValue >> 16) And &HFFFFUL)
+        PutUShort(If(sByteOrder = "II", nLow, nHigh))
+        PutUShort(If(sByteOrder = "II", nHigh, nLow))
+    End Sub
+
+    Sub PutString(ByVal sText As String)
+        For Each sLetter As Char In sText
+            BinaryData(nPointer) = CByte(AscW(sLetter))
+            nPointer += 1
+        Next
+    End Sub
+
+    ' One value of an IFD entry of the given TIFF field type, at nPointer.
+    Private Function GetIFDValue(ByVal nType As Integer) As Double
+        Dim nValue As Double
+        Select Case nType
+            Case 1, 2, 6, 7
+                nValue = GetUByte()
+            Case 3, 8
+                nValue = GetUShort(True)
+                If nType = 8 AndAlso nValue > Short.MaxValue Then nValue -= 65536
+            Case 5
+                Return GetULong(True) / GetULong(True)
+            Case 10
+                Return GetIFDValue(9) / GetIFDValue(9)
+            Case 11
+                Return BitConverter.ToSingle(BitConverter.GetBytes(CUInt(GetULong(True))), 0)
+            Case Else
+                nValue = GetULong(True)
+                If nType = 9 AndAlso nValue > Integer.MaxValue Then nValue -= 4294967296.0
+        End Select
+        Return nValue
+    End Function
+
+    Private Sub ReadMatrix(ByVal nMatrix(,) As Double, ByVal nCount As Long, ByVal nType As Integer)
+        For i = 0 To nCount - 1
+            nMatrix(i \ 3, i Mod 3) = GetIFDValue(nType)
+        Next
+    End Sub
+
+    ' Reads the IFD at nPointer. bExif: the EXIF IFD, whose values go into Item.
+    Sub ReadIFDEntries(ByRef Item As HDRFile, Optional ByVal bExif As Boolean = False)
+        Dim nSizes() As Integer = {0, 1, 1, 2, 4, 8, 1, 1, 2, 4, 8, 4, 8, 4}
+        Dim nEntries, nTag, nType As Integer, nCount, nNext, i As Long
+        If nNewSubFileType = -1 Then ' first IFD of the file: DNG defaults of the file-wide tags
+            For i = 0 To 3
+                Tiff.nAnalogueBalance(i) = 1
+            Next
+            For Each aMatrix As Double(,) In {Tiff.nColourMatrix1, Tiff.nColourMatrix2, Tiff.nForwardMatrix1, Tiff.nForwardMatrix2, Tiff.nCalibrationMatrix1, Tiff.nCalibrationMatrix2}
+                Array.Clear(aMatrix, 0, aMatrix.Length)
+                If aMatrix Is Tiff.nCalibrationMatrix1 OrElse aMatrix Is Tiff.nCalibrationMatrix2 Then aMatrix(0, 0) = 1 : aMatrix(1, 1) = 1 : aMatrix(2, 2) = 1
+            Next
+            Tiff.nCalibrationIlluminant1 = LightSource.Unknown
+            Tiff.nCalibrationIlluminant2 = LightSource.Unknown
+            Tiff.nProfileLookTableData = Nothing
+        End If
+        If Not bExif Then
+            SetDefaultIFDEntries()
+            nNewSubFileType = 0
+            nSamplesPerPixel = 1
+            ReDim nBitsPerSample(0)
+            nBitsPerSample(0) = 1
+            ReDim nStripOffsets(0)
+            Tiff.nBlackR = 1
+            Tiff.nBlackC = 1
+            ReDim Tiff.nBlackLevel(1, 1)
+        End If
+        nEntries = GetUShort(True)
+        For nEntry = 1 To nEntries
+            nTag = GetUShort(True)
+            nType = GetUShort(True)
+            nCount = CLng(GetULong(True))
+            nNext = nPointer + 4
+            If nType < nSizes.Length AndAlso nCount * nSizes(nType) > 4 Then nPointer = CLng(GetULong(True))
+            Select Case nTag
+                Case TiffTag.NewSubfileType
+                    nNewSubFileType = GetIFDValue(nType)
+                Case TiffTag.ImageWidth
+                    nOriginalWidth = GetIFDValue(nType)
+                Case TiffTag.ImageLength
+                    nOriginalHeight = GetIFDValue(nType)
+                Case TiffTag.BitsPerSample
+                    ReDim nBitsPerSample(nCount - 1)
+                    For i = 0 To nCount - 1
+                        nBitsPerSample(i) = GetIFDValue(nType)
+                    Next
+                Case TiffTag.Compression
+                    nCompression = GetIFDValue(nType)
+                Case TiffTag.PhotometricInterpretation
+                    nPhotometricInterpretation = GetIFDValue(nType)
+                Case TiffTag.StripOffsets
+                    ReDim nStripOffsets(nCount - 1)
+                    For i = 0 To nCount - 1
+                        nStripOffsets(i) = GetIFDValue(nType)
+                    Next
+                Case TiffTag.SamplesPerPixel
+                    nSamplesPerPixel = GetIFDValue(nType)
+                Case 322 ' TileWidth
+                    nTileWidth = GetIFDValue(nType)
+                Case 323 ' TileLength
+                    nTileLength = GetIFDValue(nType)
+                Case 324 ' TileOffsets
+                    nTiles = nCount
+                    ReDim nTileOffsets(nCount - 1)
+                    For i = 0 To nCount - 1
+                        nTileOffsets(i) = GetIFDValue(nType)
+                    Next
+                Case 330 ' SubIFDs
+                    For i = 0 To nCount - 1
+                        IFDs.Add(GetIFDValue(nType))
+                    Next
+                Case 33422 ' CFAPattern of a 2 x 2 repeat, row by row; nCFA(column, row)
+                    ReDim nCFA(1, 1)
+                    For i = 0 To 3
+                        nCFA(i Mod 2, i \ 2) = GetUByte()
+                    Next
+                Case TiffTag.BlackLevelRepeatDim
+                    Tiff.nBlackR = GetIFDValue(nType)
+                    Tiff.nBlackC = GetIFDValue(nType)
+                Case TiffTag.BlackLevel
+                    Dim nValues(nCount - 1) As Double
+                    For i = 0 To nCount - 1
+                        nValues(i) = GetIFDValue(nType)
+                    Next
+                    For i = 0 To 3
+                        Tiff.nBlackLevel(i Mod 2, i \ 2) = nValues(((i \ 2) Mod Tiff.nBlackR) * Tiff.nBlackC + (i Mod 2) Mod Tiff.nBlackC)
+                    Next
+                Case 50717 ' WhiteLevel
+                    DNGWhite = GetIFDValue(nType)
+                Case TiffTag.ColourMatrix1
+                    ReadMatrix(Tiff.nColourMatrix1, nCount, nType)
+                Case TiffTag.ColourMatrix2
+                    ReadMatrix(Tiff.nColourMatrix2, nCount, nType)
+                Case TiffTag.CalibrationMatrix1
+                    ReadMatrix(Tiff.nCalibrationMatrix1, nCount, nType)
+                Case TiffTag.CalibrationMatrix2
+                    ReadMatrix(Tiff.nCalibrationMatrix2, nCount, nType)
+                Case TiffTag.ForwardMatrix1
+                    ReadMatrix(Tiff.nForwardMatrix1, nCount, nType)
+                Case TiffTag.ForwardMatrix2
+                    ReadMatrix(Tiff.nForwardMatrix2, nCount, nType)
+                Case TiffTag.AnalogueBalance
+                    For i = 0 To nCount - 1
+                        Tiff.nAnalogueBalance(i) = GetIFDValue(nType)
+                    Next
+                Case TiffTag.AsShotNeutral
+                    For i = 0 To nCount - 1
+                        Tiff.nAsShotNeutral(i) = GetIFDValue(nType)
+                    Next
+                Case TiffTag.CalibrationIlluminant1
+                    Tiff.nCalibrationIlluminant1 = GetIFDValue(nType)
+                Case TiffTag.CalibrationIlluminant2
+                    Tiff.nCalibrationIlluminant2 = GetIFDValue(nType)
+                Case TiffTag.CameraCalibrationSignature
+                    Tiff.sCameraCalibrationSignature = GetString(nCount).TrimEnd(ChrW(0))
+                Case TiffTag.ProfileCalibrationSignature
+                    Tiff.sProfileCalibrationSignature = GetString(nCount).TrimEnd(ChrW(0))
+                Case TiffTag.ProfileLookTableDims
+                    Tiff.nHueDims = GetIFDValue(nType)
+                    Tiff.nSatDims = GetIFDValue(nType)
+                    Tiff.nValDims = GetIFDValue(nType)
+                Case TiffTag.ProfileLookTableData
+                    ReDim Tiff.nProfileLookTableData(nCount - 1)
+                    For i = 0 To nCount - 1
+                        Tiff.nProfileLookTableData(i) = GetIFDValue(nType)
+                    Next
+                Case TiffTag.EXIF
+                    nPointer = GetIFDValue(nType)
+                    ReadIFDEntries(Item, True)
+                Case 33434 ' ExposureTime, shown as LoadItem shows a JPEG's
+                    Dim nNumerator As Long = GetULong(True), nDenominator As Long = GetULong(True)
+                    Item.shutter = If(nDenominator = 1, nNumerator.ToString, "1/" & (nDenominator / nNumerator).ToString)
+                Case 33437 ' FNumber
+                    Item.f = GetIFDValue(nType)
+                Case 34855 ' ISOSpeedRatings
+                    Item.ISO = GetIFDValue(nType)
+                Case 37380 ' ExposureBiasValue
+                    Item.EC = Round(GetIFDValue(nType), 2)
+            End Select
+            nPointer = nNext
+        Next
+    End Sub
+
     Sub LoadTiffInformation(ByRef Item As HDRFile)
         Dim Temp1 As ULong, H As Double, S As Double, L As Double
         Dim sInput As String = Item.InputFile
@@ -47,7 +262,7 @@ Partial Public Class Form1
 
         nNewSubFileType = -1
         IFDs = New Collection
-        While (nNewSubFileType = -1) Or (nNewSubFileType <> 0 And IFDs.Count > 0)
+        While nNewSubFileType <> 0
             ReadIFDEntries(Item)
             If Not nNewSubFileType = 0 Then
                 nPointer = CLng(IFDs.Item(1))

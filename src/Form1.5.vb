@@ -131,7 +131,7 @@ Partial Public Class Form1
 
     Public Sub HuffExtend(ByRef x As Integer, ByVal s As Integer)
         If x < extendTest(s) Then                                   'AKA JPEG_RECEIVE()
-            x += extendOffset(s)
+            x += extendOffset(s) - &H100000000L ' the offset read as a signed 32-bit value
         End If
     End Sub
 
@@ -916,10 +916,11 @@ ContinueProcessing:
         ReDim nList(InputData(CurrentData).PixCount)
         ReDim nPosition(InputData(CurrentData).PixCount)
 
-        Parallel.For(0, nArraySize, Sub(i As Integer) 'grab myPixel 
-                                        Dim myPixel As Integer = PixelLists(i).Length
-                                        ReDim PixelLists(i).Pixels(myPixel)
-                                    End Sub)
+        Parallel.For(0, nArraySize + 1, Sub(i As Integer) 'grab myPixel, keeping the room the list had and starting it empty
+                                            Dim myPixel As Integer = PixelLists(i).Length
+                                            ReDim PixelLists(i).Pixels(myPixel)
+                                            PixelLists(i).ListEnd = myPixel : PixelLists(i).Length = 0
+                                        End Sub)
         For nIndex = 0 To InputData(CurrentData).PixCount - 1
             bDone(nIndex) = False
             nList(nIndex) = 0
@@ -967,10 +968,11 @@ ContinueProcessing:
         GC.Collect()
         ProgressLabel.Text = "Mapping highlights"
         ProgressLabel.Invalidate()
-        Parallel.For(0, nArraySize, Sub(i As Integer) 'grab myPixel 
-                                        Dim myPixel As Integer = PixelLists(i).Length
-                                        ReDim PixelLists(i).Pixels(myPixel)
-                                    End Sub)
+        Parallel.For(0, nArraySize + 1, Sub(i As Integer) 'grab myPixel, keeping the room the list had and starting it empty
+                                            Dim myPixel As Integer = PixelLists(i).Length
+                                            ReDim PixelLists(i).Pixels(myPixel)
+                                            PixelLists(i).ListEnd = myPixel : PixelLists(i).Length = 0
+                                        End Sub)
         For nIndex = 0 To InputData(CurrentData).PixCount - 1
             bDone(nIndex) = False
             nList(nIndex) = 0

@@ -375,8 +375,9 @@ Partial Public Class Form1
 
         SaveSetting("AutoHDR", "User", "LeftWatermarkBitmap", SharedFunctions.LeftWatermarkBitmap)
         SaveSetting("AutoHDR", "User", "RightWatermarkBitmap", SharedFunctions.RightWatermarkBitmap)
-        ' Runs only after every setting has been written.
-        Application.Exit()
+        ' Runs only after every setting has been written. Exit closes this form again (reason
+        ' ApplicationExitCall); under Mono a second Exit from there would recurse without end.
+        If e.CloseReason <> CloseReason.ApplicationExitCall Then Application.Exit()
     End Sub
     Private Sub Form1_Resize(sender As Object, e As EventArgs) Handles Me.Resize
         Dim frm = CType(sender, Control)
@@ -416,9 +417,9 @@ Partial Public Class Form1
             If HDR.ThumbnailBitmap Is Nothing Then
                 HDR.BuildThumbnail(False)
                 Dim state As Object = Nothing
-                ' This loop runs on a Task thread, so LoadItem is queued through SC. SC was
-                ' created with the form, so the call runs on the form's thread.
-                SC.Post(New SendOrPostCallback(AddressOf LoadItem), state)
+                ' This loop runs on a Task thread, so the repaint that shows the new thumbnail is
+                ' queued through SC. SC was created with the form, so it runs on the form's thread.
+                SC.Post(New SendOrPostCallback(AddressOf CanvasArea.Invalidate), state)
             End If
         Next
         HDR = Nothing

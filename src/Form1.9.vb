@@ -747,4 +747,135 @@ Partial Public Class Form1
 
     End Sub
 
+    Private Sub DownButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles DownButton.Click
+
+        If nFirstThumbnail < HDRFiles.Count Then
+            nFirstThumbnail += 1
+            On Error Resume Next
+            Refresh()
+        End If
+
+    End Sub
+
+    Private Sub ThumbButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ThumbButton.Click
+        bThumbs = Not bThumbs
+        ResizeControls()
+        On Error Resume Next
+        Refresh()
+    End Sub
+
+    Private Sub ZoomButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ZoomButton.Click
+        bZoom = Not bZoom
+        UpdateView(False, 0.5, 0.5)
+    End Sub
+
+    ''' <summary>
+    ''' A click on a thumbnail in the strip loads that file.
+    ''' </summary>
+    Private Sub CanvasArea_MouseDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles CanvasArea.MouseDown
+        If bProcessing Or Not bThumbs Or e.X < ExpPoints Or e.X >= ExpPoints + nThumbnailWidth Then Exit Sub
+        For Each aFile As HDRFile In HDRFiles
+            If e.Y >= aFile.yTop AndAlso e.Y < aFile.yBottom Then
+                LoadItem(aFile)
+                DisableButtons(False)
+                Exit Sub
+            End If
+        Next
+    End Sub
+
+    Private Sub UserNoise_ValueChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles UserNoise.ValueChanged
+        If bSuppressPreview Then Exit Sub
+        PresetBox.Text = "Custom"
+        nUserNoise = UserNoise.Value
+        DoPreview()
+    End Sub
+
+    Private Sub UserSharpen_ValueChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles UserSharpen.ValueChanged
+        If bSuppressPreview Then Exit Sub
+        PresetBox.Text = "Custom"
+        nUserSharpen = UserSharpen.Value
+        DoPreview()
+    End Sub
+
+    Private Sub InfoButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles InfoButton.Click
+        MsgBox(FileNameLbl.Text & vbCrLf & "Original size: " & nOriginalWidth & " x " & nOriginalHeight & vbCrLf & "Working size: " & nResizedW & " x " & nResizedH & vbCrLf & _
+               "ISO: " & Trim(ISOLbl.Text) & vbCrLf & "Aperture: " & ApertureLbl.Text & vbCrLf & "Shutter: " & ShutterLbl.Text & vbCrLf & "Compensation: " & CompensationLbl.Text, MsgBoxStyle.OkOnly, "More Info")
+    End Sub
+
+    ''' <summary>
+    ''' Reprocesses the preview when it is showing or auto preview is on.
+    ''' </summary>
+    Public Sub DoPreview()
+        If HDRFiles.Count = 0 Then Exit Sub
+        If PreviewWindow.Visible Or AdvancedOptions.AutoPreview.Checked Then
+            Process(1)
+            PreviewWindow.Show()
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Lays out the thumbnail strip and its buttons at the left of CanvasArea, and OriginalBox and
+    ''' IntroBox in the rest of it, leaving room for the rulers; the image keeps its aspect.
+    ''' </summary>
+    Public Sub ResizeControls()
+        Dim nLeft As Integer = CanvasArea.Left + ExpPoints
+        UpButton.Visible = bThumbs
+        DownButton.Visible = bThumbs
+        UpButton.Location = New Point(nLeft, CanvasArea.Top + 4)
+        DownButton.Location = New Point(nLeft, CanvasArea.Bottom - 4 - DownButton.Height)
+        If bThumbs Then nLeft += nThumbnailWidth
+        ThumbButton.SetBounds(nLeft + 6, CanvasArea.Top, ThumbButton.Width, CanvasArea.Height)
+        nLeft = ThumbButton.Right + 25
+        Dim nTop As Integer = CanvasArea.Top + 25
+        Dim nW As Integer = Math.Max(1, CanvasArea.Right - ExpPoints - nLeft)
+        Dim nH As Integer = Math.Max(1, CanvasArea.Bottom - ExpPoints - nTop)
+        IntroBox.SetBounds(nLeft, nTop, nW, nH)
+        OriginalBox.SetBounds(nLeft, nTop, nW, nH)
+        If nResizedW > 0 AndAlso nResizedH > 0 Then
+            Dim nScale As Double = Math.Min(nW / nResizedW, nH / nResizedH)
+            OriginalBox.Size = New Size(Math.Max(1, CInt(nResizedW * nScale)), Math.Max(1, CInt(nResizedH * nScale)))
+        End If
+        PreviewWindow.ClientSize = New Size(nPreviewW, nPreviewH)
+        PreviewWindow.PreviewBox.Size = New Size(nPreviewW, nPreviewH)
+        CanvasArea.Invalidate()
+    End Sub
+
+    ''' <summary>
+    ''' Draws the luminance histograms of the current original and of the result (the original
+    ''' until it has been processed) and shows them.
+    ''' </summary>
+    Private Sub BuildHistograms()
+        Dim aResult As ImageData = InputData(CurrentData)
+        If (CurrentData = 0 And bFullProcessed) Or (CurrentData <> 0 And bPreviewProcessed) Then aResult = OutputData(CurrentData)
+        DrawHistogram(InputData(CurrentData), aHistogramOriginalBitmap)
+        DrawHistogram(aResult, aHistogramBitmap)
+        OriginalHistogram.Image = aHistogramOriginalBitmap
+        NewHistogram.Image = aHistogramBitmap
+        OriginalHistogram.Refresh()
+        NewHistogram.Refresh()
+    End Sub
+
+    Private Sub DrawHistogram(ByVal data As ImageData, ByVal aBitmap As Bitmap)
+        Dim nColumns(aBitmap.Width - 1) As Double
+        Array.Clear(nBigHistogram, 0, nBigHistogram.Length)
+        For i As Integer = 0 To data.PixCount - 1
+            With data.pixRGB(i)
+                nBigHistogram(cap(0.299 * .R + 0.587 * .G + 0.114 * .B, 0, nArraySize, False)) += 1
+            End With
+        Next
+        BigTotal = 1
+        For i As Integer = 0 To nArraySize
+            nColumns(i * aBitmap.Width \ (nArraySize + 1)) += nBigHistogram(i)
+        Next
+        For Each nCount As Double In nColumns
+            BigTotal = Math.Max(BigTotal, nCount)
+        Next
+        Dim aGraphics As Graphics = Graphics.FromImage(aBitmap)
+        aGraphics.Clear(Color.White)
+        For x As Integer = 0 To aBitmap.Width - 1
+            aGraphics.DrawLine(Pens.DimGray, x, aBitmap.Height - 1, x, CInt((aBitmap.Height - 1) * (1 - nColumns(x) / BigTotal)))
+        Next
+        aGraphics.Dispose()
+    End Sub
+
 End Class

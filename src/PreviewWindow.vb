@@ -100,11 +100,6 @@ Public Class PreviewWindow
         PreviewBox.Invalidate()
     End Sub
 
-    Function capInt(ByRef n As Int32, ByRef nMin As Int32, ByRef nMax As Int32) As Int32
-        If n < nMin Then Return nMin
-        If n > nMax Then Return nMax
-        Return n
-    End Function
     Dim x1, x2, y1, y2 As UInt16
     Private Sub PreviewBox_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles PreviewBox.Paint
         If Not selecting Then Exit Sub

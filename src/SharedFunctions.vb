@@ -20,6 +20,12 @@ Module SharedFunctions
     Public RightWatermarkBitmap As String = "" ' just the filepath
     Public RightWatermarkBmp As Bitmap = Nothing
 
+    Function capInt(ByRef n As Int32, ByRef nMin As Int32, ByRef nMax As Int32) As Int32
+        If n < nMin Then Return nMin
+        If n > nMax Then Return nMax
+        Return n
+    End Function
+
 
     ' Add a watermark that fits at the bottom of the image. If the image does not
     ' have enough height then shift the watermark upwards as necessary.

@@ -242,11 +242,11 @@ Public Class Watermarks
     Private Sub SelectBmp_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SelectBmp.Click
         ' Setting the check raises CheckBitmap_CheckedChanged, which opens the picker, so either
         ' branch shows it once.
+        TextCheck.Checked = False
         If CheckBitmap.Checked = True Then
             SelectBitmap()
         Else
             CheckBitmap.Checked = True
         End If
-        TextCheck.Checked = False
     End Sub
 End Class
