@@ -523,7 +523,6 @@ Partial Public Class Form1
         Dim nTags As Integer
         Dim nPixel As Long
         Dim nRowLength As ULong
-        Dim nBytes As Long
         Dim pItem As PropertyItem
         Dim nStrip As ULong
         Dim nRow, nCol As Integer
@@ -638,11 +637,6 @@ Partial Public Class Form1
                 PutULong(nDataStart + (nStrip - 1) * nRowLength)
             Next nStrip
 
-            nBytes = 3 * nResizedW
-            While nBytes Mod 4 <> 0
-                nBytes += 1
-            End While
-
             For nRow = 0 To nSaveH - 1
                 For nCol = 0 To nSaveW - 1
                     ' Each output pixel covers a fractional source span. For example, 1000 source
@@ -651,16 +645,14 @@ Partial Public Class Form1
                     xEnd = (nCol + 1) * nResizedW / nSaveW
                     yStart = nRow * nResizedH / nSaveH
                     yEnd = (nRow + 1) * nResizedH / nSaveH
-                    If yEnd = nSaveH Then yEnd -= 1
-                    If xEnd = nSaveW Then xEnd = nSaveW - 1
 
                     total = 0
                     sumR = 0
                     sumG = 0
                     sumB = 0
-                    For srcX = Int(xStart) To Int(xEnd)
-                        For srcY = Int(yStart) To Int(yEnd)
-                            nPixel = srcY * nBytes + srcX * 3
+                    For srcX = Int(xStart) To Math.Min(Int(xEnd), nResizedW - 1)
+                        For srcY = Int(yStart) To Math.Min(Int(yEnd), nResizedH - 1)
+                            nPixel = srcY * nResizedW + srcX
                             weight = 1
                             ' Edge columns and rows count only by their covered fraction. With
                             ' 2.5..5.0, column 2 weighs 0.5 and column 5 weighs 0.
@@ -668,7 +660,7 @@ Partial Public Class Form1
                             If srcX = Int(xEnd) Then weight *= xEnd - Int(xEnd)
                             If srcY = Int(yStart) Then weight *= Int(yStart + 1) - yStart
                             If srcY = Int(yEnd) Then weight *= yEnd - Int(yEnd)
-                            With FullImageData.pixRGB(nPixel)
+                            With OutputData(0).pixRGB(nPixel)
                                 sumR += .R * weight
                                 sumG += .G * weight
                                 sumB += .B * weight

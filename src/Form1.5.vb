@@ -620,7 +620,7 @@ ContinueProcessing:
     End Function
 
     Public Function GetDri(ByRef dcPtr As DecompressInfo) As Integer
-        If GetUShort(True) <> 4 Then Return (-1)    'The length is supposed to be 4 bytes, thus we throw an error if this isn't the case
+        If GetUShort(False) <> 4 Then Return (-1)    'The length is supposed to be 4 bytes, thus we throw an error if this isn't the case
 
         dcPtr.restartInterval = GetUShort(False)    'Restart interval can be changed in the middle of the image, thus a DRI is inserted into the bistream
 
@@ -789,7 +789,7 @@ ContinueProcessing:
 
 
         Do
-            Position = InStr(Position, ScanString, "\", CompareMethod.Text)
+            Position = InStr(Position, ScanString, IO.Path.DirectorySeparatorChar, CompareMethod.Text)
             If Position = 0 Then Exit Do                             'Exit the loop if instr is zero
             Position = Position + 1                                  '  next instr is found at location after this one (starting location of next loop
             lastPosition = Position - 1

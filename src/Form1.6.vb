@@ -412,11 +412,11 @@ Partial Public Class Form1
         If newDir = "" Then
 
         Else
-            newDir = Replace(newDir, "/", "\")
-            If Mid(newDir, Len(newDir), 1) <> "\" Then newDir = newDir & "\"
+            newDir = Replace(newDir, IO.Path.AltDirectorySeparatorChar, IO.Path.DirectorySeparatorChar)
+            If Mid(newDir, Len(newDir), 1) <> IO.Path.DirectorySeparatorChar Then newDir = newDir & IO.Path.DirectorySeparatorChar
             ' A leading backslash or a drive colon means an absolute folder; anything else goes
             ' under the input directory.
-            If Mid(newDir, 1, 1) = "\" Or InStr(newDir, ":") > 0 Then
+            If Mid(newDir, 1, 1) = IO.Path.DirectorySeparatorChar Or InStr(newDir, ":") > 0 Then
                 InDir = newDir
             Else
                 InDir = InDir & newDir

@@ -298,9 +298,7 @@ Partial Public Class Form1
         End If
         SaveSetting("AutoHDR", "User", "Smoothing", sSmoothing)
 
-        ' Unlike the before/after resize digits, "3" is also stored when neither thumbnail box is
-        ' checked.
-        ThumbResize = "3"
+        ThumbResize = "0"
         If AdvancedOptions.Option2Thumb.Checked = True And AdvancedOptions.Option3Thumb.Checked = True Then
             ThumbResize = "3"
         End If

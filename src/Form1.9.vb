@@ -253,14 +253,16 @@ Partial Public Class Form1
                     nPreviewW = Int(AdvancedOptions.PreviewSize.Text) * (nResizedW / nResizedH)
                 End If
             End If
+            nPreviewW = Math.Min(nPreviewW, nResizedW)
+            nPreviewH = Math.Min(nPreviewH, nResizedH)
 
             InputData(1).Resize(nPreviewW, nPreviewH)
             InputData(1).ResizeRGB()
             OutputData(1).Resize(nPreviewW, nPreviewH)
             OutputData(1).ResizeRGB()
 
-            ' The crop is centred: (3000 \ 2) - (600 \ 2) = 1200. The shifts are UInt16, so the
-            ' preview must be no larger than the resized image; a negative shift overflows.
+            ' The crop is centred: (3000 \ 2) - (600 \ 2) = 1200. The shifts are UInt16; the
+            ' preview was cut to the resized image above, so they cannot go negative.
             xxxShift = nResizedW \ 2 - nPreviewW \ 2
             yyyShift = nResizedH \ 2 - nPreviewH \ 2
             For xxx = 0 To nPreviewW - 1
@@ -829,6 +831,7 @@ Partial Public Class Form1
         Dim nTop As Integer = CanvasArea.Top + 25
         Dim nW As Integer = Math.Max(1, CanvasArea.Right - ExpPoints - nLeft)
         Dim nH As Integer = Math.Max(1, CanvasArea.Bottom - ExpPoints - nTop)
+        ZoomButton.Location = New Point(nLeft - 25, nTop - 25)
         IntroBox.SetBounds(nLeft, nTop, nW, nH)
         OriginalBox.SetBounds(nLeft, nTop, nW, nH)
         If nResizedW > 0 AndAlso nResizedH > 0 Then

@@ -172,7 +172,7 @@ Partial Public Class Form1
                                    Dim y0 As Integer = y * src.H \ dst.H, y1 As Integer = Math.Max(y0 + 1, (y + 1) * src.H \ dst.H)
                                    For x As Integer = 0 To dst.W - 1
                                        Dim x0 As Integer = x * src.W \ dst.W, x1 As Integer = Math.Max(x0 + 1, (x + 1) * src.W \ dst.W)
-                                       Dim r, g, b, n As Long
+                                       Dim r As Long = 0, g As Long = 0, b As Long = 0, n As Long = 0
                                        For sy As Integer = y0 To y1 - 1
                                            For sx As Integer = x0 To x1 - 1
                                                With src.pixRGB(sy * src.W + sx)

@@ -22,16 +22,16 @@ Public Class CoreTests
         Return GetType(AutoHDR.Form1).GetField("aNewBitmap", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
     End Function
 
-    ''' <summary>Standard deviation of the green channel: a measure of contrast.</summary>
+    ''' <summary>Mean step between neighbouring pixels of the green channel: a measure of local contrast.</summary>
     Friend Shared Function Spread(ByVal aBitmap As Bitmap) As Double
-        Dim nSum, nSquares As Double, n As Integer = aBitmap.Width * aBitmap.Height
-        For y As Integer = 0 To aBitmap.Height - 1
-            For x As Integer = 0 To aBitmap.Width - 1
-                Dim v As Double = aBitmap.GetPixel(x, y).G
-                nSum += v : nSquares += v * v
+        Dim nSum As Double
+        For y As Integer = 0 To aBitmap.Height - 2
+            For x As Integer = 0 To aBitmap.Width - 2
+                Dim v As Integer = aBitmap.GetPixel(x, y).G
+                nSum += Math.Abs(v - aBitmap.GetPixel(x + 1, y).G) + Math.Abs(v - aBitmap.GetPixel(x, y + 1).G)
             Next
         Next
-        Return Math.Sqrt(nSquares / n - (nSum / n) ^ 2)
+        Return nSum / ((aBitmap.Width - 1) * (aBitmap.Height - 1))
     End Function
 
     <Fact>
@@ -64,6 +64,11 @@ Public Class CoreTests
                  Assert.Equal(320, CInt(Field(f, "nOriginalWidth")))
                  Assert.Equal(320 / 240, f.OriginalBox.Width / f.OriginalBox.Height, 1)
                  Assert.Equal(60, aFiles(0).ThumbnailBitmap.Width)
+                 Using aSource As New Bitmap(sPhoto)
+                     For Each x As Integer In {40, 160, 230, 300}
+                         Assert.InRange(AutoHDR.Form1.aOriginalBitmap.GetPixel(x, 120).R - CInt(aSource.GetPixel(x, 120).R), -2, 2)
+                     Next
+                 End Using
              End Sub)
     End Sub
 

@@ -1,30 +1,17 @@
 Public Class SettingsTests
 
-    ''' <summary>Runs body, then puts the program's registry section back as it was.</summary>
-    Private Shared Sub KeepSettings(ByVal body As Action)
-        Dim aKept As String(,) = GetAllSettings("AutoHDR", "User")
-        Try
-            body()
-        Finally
-            Try
-                DeleteSetting("AutoHDR", "User")
-            Catch
-            End Try
-            If aKept IsNot Nothing Then
-                For n As Integer = 0 To aKept.GetUpperBound(0)
-                    SaveSetting("AutoHDR", "User", aKept(n, 0), aKept(n, 1))
-                Next
-            End If
-        End Try
-    End Sub
-
     ''' <summary>
-    ''' Closing as Application.Exit closes the form (ApplicationExitCall), so the handler saves the
-    ''' settings without exiting, which would close every open form.
+    ''' Saves the settings as closing does, then drops the forms so that the next MainForm() is a
+    ''' fresh run that reads them back. ApplicationExitCall is the reason Application.Exit closes the
+    ''' form with, so the handler does not exit (which would close every open form).
     ''' </summary>
-    Private Shared Sub CloseAndSave(ByVal f As AutoHDR.Form1)
+    Private Shared Function CloseAndRestart(ByVal f As AutoHDR.Form1) As AutoHDR.Form1
         CallPrivate(f, "Form1_FormClosing", f, New FormClosingEventArgs(CloseReason.ApplicationExitCall, False))
-    End Sub
+        AutoHDR.My.MyProject.Forms.Form1 = Nothing
+        AutoHDR.My.MyProject.Forms.AdvancedOptions = Nothing
+        AutoHDR.SharedFunctions.LeftWatermarkFont = Nothing
+        Return MainForm()
+    End Function
 
     ''' <summary>Mean green difference of two bitmaps over a w x h area at (x, y).</summary>
     Private Shared Function Diff(ByVal a As Bitmap, ByVal b As Bitmap, ByVal x As Integer, ByVal y As Integer, ByVal w As Integer, ByVal h As Integer) As Double
@@ -40,48 +27,42 @@ Public Class SettingsTests
     <Fact>
     Public Sub SettingsTakeEffectAndAreKeptAcrossRuns()
         Dim sDir As String = TempDir()
-        KeepSettings(Sub()
-                         OnUI(Sub()
-                                  Dim f As AutoHDR.Form1 = MainForm()
-                                  With AutoHDR.My.MyProject.Forms.AdvancedOptions
-                                      .AutoPreview.Checked = True : .Preview100.Checked = True : .PreviewSize.Text = "100"
-                                      .Resize2Before.Checked = True : .Resize3Before.Checked = False : .MaximumWidthBefore.Text = "160"
-                                      .Resize2After.Checked = False : .Resize3After.Checked = True : .MaximumHeightAfter.Text = "60"
-                                      .ThumbnailBox.Checked = True : .MaximumWidthThumb.Text = "40" : .MaximumHeightThumb.Text = "40"
-                                      .Smooth3.Checked = True : .JPEGQuality.Text = "60"
-                                      .MainDir.Text = sDir : .MainName.Text = "<n>-<name>.<ext>" : .ThumbName.Text = "<name>-t.<ext>"
-                                      .StartDirectory.Text = sDir
-                                  End With
-                                  AutoHDR.SharedFunctions.LeftWatermarkFont = New Font(FontFamily.GenericSansSerif, 12, FontStyle.Bold Or FontStyle.Italic)
-                                  AutoHDR.SharedFunctions.LeftWatermarkColour = Color.FromArgb(10, 20, 30)
-                                  CloseAndSave(f)
-                              End Sub)
-                         AutoHDR.SharedFunctions.LeftWatermarkFont = Nothing
-                         OnUI(Sub()
-                                  Dim f As AutoHDR.Form1 = MainForm()
-                                  Assert.Equal(sDir, f.OpenFileDialog1.InitialDirectory)
-                                  Assert.Equal(FontStyle.Bold Or FontStyle.Italic, AutoHDR.SharedFunctions.LeftWatermarkFont.Style)
-                                  Assert.Equal(12, AutoHDR.SharedFunctions.LeftWatermarkFont.SizeInPoints)
-                                  Assert.Equal(Color.FromArgb(10, 20, 30).ToArgb(), AutoHDR.SharedFunctions.LeftWatermarkColour.ToArgb())
-                                  Dim aFiles = CoreTests.Open(f, CoreTests.sPhoto)
-                                  Assert.False(f.PreviewButton.Enabled)
-                                  Assert.Equal({160, 100, 100}, {CInt(f.nResizedW), f.nPreviewW, f.nPreviewH})
-                                  f.ProcessButton.PerformClick()
-                                  Assert.Equal(3, CInt(Field(f, "nUserSmoothing")))
-                                  f.SaveFileDialog1.FilterIndex = 1
-                                  f.SaveImage(Replace(CallPrivate(f, "GetNewFilename", aFiles(0), False), "<ext>", "jpg"), CallPrivate(f, "GetNewFilename", aFiles(0), True))
-                                  Dim sSaved As String = Path.Combine(sDir, "1-photo.jpg")
-                                  Using aSaved As New Bitmap(sSaved), aThumb As New Bitmap(Path.Combine(sDir, "photo-t.jpg"))
-                                      Assert.Equal(New Size(80, 60), aSaved.Size)
-                                      Assert.Equal(New Size(40, 30), aThumb.Size)
-                                  End Using
-                                  ' Quality 100 - 60 = 40 scales the first luminance table entry, 16, to 20.
-                                  Dim b() As Byte = File.ReadAllBytes(sSaved)
-                                  Dim n As Integer = 0
-                                  While Not (b(n) = &HFF AndAlso b(n + 1) = &HDB) : n += 1 : End While
-                                  Assert.Equal(20, CInt(b(n + 5)))
-                              End Sub)
-                     End Sub)
+        OnUI(Sub()
+                 Dim f As AutoHDR.Form1 = MainForm()
+                 With AutoHDR.My.MyProject.Forms.AdvancedOptions
+                     .AutoPreview.Checked = True : .Preview100.Checked = True : .PreviewSize.Text = "100"
+                     .Resize2Before.Checked = True : .Resize3Before.Checked = False : .MaximumWidthBefore.Text = "160"
+                     .Resize2After.Checked = False : .Resize3After.Checked = True : .MaximumHeightAfter.Text = "60"
+                     .ThumbnailBox.Checked = True : .MaximumWidthThumb.Text = "40" : .MaximumHeightThumb.Text = "40"
+                     .Smooth3.Checked = True : .JPEGQuality.Text = "60"
+                     .MainDir.Text = sDir : .MainName.Text = "<n>-<name>.<ext>" : .ThumbName.Text = "<name>-t.<ext>"
+                     .StartDirectory.Text = sDir
+                 End With
+                 AutoHDR.SharedFunctions.LeftWatermarkFont = New Font(FontFamily.GenericSansSerif, 12, FontStyle.Bold Or FontStyle.Italic)
+                 AutoHDR.SharedFunctions.LeftWatermarkColour = Color.FromArgb(10, 20, 30)
+                 f = CloseAndRestart(f)
+                 Assert.Equal(sDir, f.OpenFileDialog1.InitialDirectory)
+                 Assert.Equal(FontStyle.Bold Or FontStyle.Italic, AutoHDR.SharedFunctions.LeftWatermarkFont.Style)
+                 Assert.Equal(12, AutoHDR.SharedFunctions.LeftWatermarkFont.SizeInPoints)
+                 Assert.Equal(Color.FromArgb(10, 20, 30).ToArgb(), AutoHDR.SharedFunctions.LeftWatermarkColour.ToArgb())
+                 Dim aFiles = CoreTests.Open(f, CoreTests.sPhoto)
+                 Assert.False(f.PreviewButton.Enabled)
+                 Assert.Equal({160, 100, 100}, {CInt(f.nResizedW), f.nPreviewW, f.nPreviewH})
+                 f.ProcessButton.PerformClick()
+                 Assert.Equal(3, CInt(Field(f, "nUserSmoothing")))
+                 f.SaveFileDialog1.FilterIndex = 1
+                 f.SaveImage(Replace(CallPrivate(f, "GetNewFilename", aFiles(0), False), "<ext>", "jpg"), CallPrivate(f, "GetNewFilename", aFiles(0), True))
+                 Dim sSaved As String = Path.Combine(sDir, "1-photo.jpg")
+                 Using aSaved As New Bitmap(sSaved), aThumb As New Bitmap(Path.Combine(sDir, "photo-t.jpg"))
+                     Assert.Equal(New Size(80, 60), aSaved.Size)
+                     Assert.Equal(New Size(40, 30), aThumb.Size)
+                 End Using
+                 ' Quality 100 - 60 = 40 scales the first luminance table entry, 16, to 20.
+                 Dim b() As Byte = File.ReadAllBytes(sSaved)
+                 Dim n As Integer = 0
+                 While Not (b(n) = &HFF AndAlso b(n + 1) = &HDB) : n += 1 : End While
+                 Assert.Equal(20, CInt(b(n + 5)))
+             End Sub)
     End Sub
 
     <Fact>
@@ -92,45 +73,43 @@ Public Class SettingsTests
             g.Clear(Color.Red)
             aMark.Save(sMark, Imaging.ImageFormat.Png)
         End Using
-        KeepSettings(Sub()
-                         ' A right bitmap chosen in an earlier run, as FormClosing keeps it; style 1 draws bitmaps.
-                         SaveSetting("AutoHDR", "User", "Watermark", "LR")
-                         SaveSetting("AutoHDR", "User", "RightWatermarkType", Str(1))
-                         SaveSetting("AutoHDR", "User", "RightWatermarkBitmap", sMark)
-                         OnUI(Sub()
-                                  Dim f As AutoHDR.Form1 = MainForm()
-                                  CoreTests.Open(f, CoreTests.sPhoto)
-                                  Dim o As AutoHDR.AdvancedOptions = AutoHDR.My.MyProject.Forms.AdvancedOptions
-                                  ' The left text is typed into the Watermarks dialog that the settings open, and a
-                                  ' click on its second preview (plain text) picks it.
-                                  Dim aTimer As New Windows.Forms.Timer With {.Interval = 1}
-                                  AddHandler aTimer.Tick, Sub()
-                                                              aTimer.Stop()
-                                                              For Each aForm As Form In Application.OpenForms
-                                                                  If TypeOf aForm Is AutoHDR.Watermarks Then
-                                                                      CType(aForm, AutoHDR.Watermarks).WatermarkText.Text = "LEFT"
-                                                                      CallPrivate(CType(aForm, AutoHDR.Watermarks).Preview2, "OnClick", EventArgs.Empty)
-                                                                      Exit For
-                                                                  End If
-                                                              Next
-                                                          End Sub
-                                  aTimer.Start()
-                                  o.WMLeftButton.PerformClick()
-                                  Assert.Equal("LEFT", o.WMTextLeft.Text)
-                                  Dim sFile As String = Path.Combine(sDir, "out.jpg")
-                                  f.SaveFileDialog1.FilterIndex = 1
-                                  f.SaveImage(sFile, "")
-                                  Using aSaved As New Bitmap(sFile)
-                                      Dim nW As Integer = aSaved.Width, nH As Integer = aSaved.Height
-                                      ' The 40x20 bitmap sits 10 pixels in from the right and bottom edges.
-                                      Dim c As Color = aSaved.GetPixel(nW - 30, nH - 20)
-                                      Assert.True(c.R > 200 AndAlso c.G < 60 AndAlso c.B < 60, c.ToString())
-                                      ' The text and its fade mark the bottom left, not the image above it.
-                                      Assert.True(Diff(aSaved, CoreTests.Result(), 16, nH - 30, 40, 15) > 10, "no left watermark")
-                                      Assert.True(Diff(aSaved, CoreTests.Result(), 16, nH - 90, 40, 15) < 3, "image changed")
-                                  End Using
-                              End Sub)
-                     End Sub)
+        OnUI(Sub()
+                 ' A right bitmap chosen in an earlier run, as closing keeps it; style 1 draws bitmaps.
+                 SaveSetting("AutoHDR", "User", "Watermark", "LR")
+                 SaveSetting("AutoHDR", "User", "RightWatermarkType", Str(1))
+                 SaveSetting("AutoHDR", "User", "RightWatermarkBitmap", sMark)
+                 Dim f As AutoHDR.Form1 = MainForm()
+                 CoreTests.Open(f, CoreTests.sPhoto)
+                 Dim o As AutoHDR.AdvancedOptions = AutoHDR.My.MyProject.Forms.AdvancedOptions
+                 ' The left text is typed into the Watermarks dialog that the settings open, and a click
+                 ' on its second preview (plain text) picks it.
+                 Dim aTimer As New Windows.Forms.Timer With {.Interval = 1}
+                 AddHandler aTimer.Tick, Sub()
+                                             aTimer.Stop()
+                                             For Each aForm As Form In Application.OpenForms
+                                                 If TypeOf aForm Is AutoHDR.Watermarks Then
+                                                     CType(aForm, AutoHDR.Watermarks).WatermarkText.Text = "LEFT"
+                                                     CallPrivate(CType(aForm, AutoHDR.Watermarks).Preview2, "OnClick", EventArgs.Empty)
+                                                     Exit For
+                                                 End If
+                                             Next
+                                         End Sub
+                 aTimer.Start()
+                 CallPrivate(o.WMLeftButton, "OnClick", EventArgs.Empty)
+                 Assert.Equal("LEFT", o.WMTextLeft.Text)
+                 Dim sFile As String = Path.Combine(sDir, "out.jpg")
+                 f.SaveFileDialog1.FilterIndex = 1
+                 f.SaveImage(sFile, "")
+                 Using aSaved As New Bitmap(sFile)
+                     Dim nW As Integer = aSaved.Width, nH As Integer = aSaved.Height
+                     ' The 40x20 bitmap sits 10 pixels in from the right and bottom edges.
+                     Dim c As Color = aSaved.GetPixel(nW - 30, nH - 20)
+                     Assert.True(c.R > 200 AndAlso c.G < 60 AndAlso c.B < 60, c.ToString())
+                     ' The text and its fade mark the bottom left, not the image above it.
+                     Assert.True(Diff(aSaved, CoreTests.Result(), 16, nH - 30, 40, 15) > 10, "no left watermark")
+                     Assert.True(Diff(aSaved, CoreTests.Result(), 16, nH - 90, 40, 15) < 3, "image changed")
+                 End Using
+             End Sub)
     End Sub
 
     <Fact>
@@ -139,7 +118,6 @@ Public Class SettingsTests
                  Dim f As AutoHDR.Form1 = MainForm()
                  CoreTests.Open(f, CoreTests.sPhoto)
                  Dim o As AutoHDR.AdvancedOptions = AutoHDR.My.MyProject.Forms.AdvancedOptions
-                 o.AutoPreview.Checked = False
                  CallPrivate(o.AutoPreview, "OnClick", EventArgs.Empty)
                  Assert.True(o.AutoPreview.Checked)
                  Assert.True(AutoHDR.My.MyProject.Forms.PreviewWindow.Visible)
@@ -149,16 +127,15 @@ Public Class SettingsTests
 
     <Fact>
     Public Sub ThumbnailWithoutSizeLimitsIsKept()
-        KeepSettings(Sub()
-                         OnUI(Sub()
-                                  Dim f As AutoHDR.Form1 = MainForm()
-                                  With AutoHDR.My.MyProject.Forms.AdvancedOptions
-                                      .Option2Thumb.Checked = False : .Option3Thumb.Checked = False
-                                  End With
-                                  CloseAndSave(f)
-                                  Dim o As New AutoHDR.AdvancedOptions
-                                  Assert.False(o.Option2Thumb.Checked Or o.Option3Thumb.Checked)
-                              End Sub)
-                     End Sub)
+        OnUI(Sub()
+                 Dim f As AutoHDR.Form1 = MainForm()
+                 With AutoHDR.My.MyProject.Forms.AdvancedOptions
+                     .Option2Thumb.Checked = False : .Option3Thumb.Checked = False
+                 End With
+                 CloseAndRestart(f)
+                 With AutoHDR.My.MyProject.Forms.AdvancedOptions
+                     Assert.False(.Option2Thumb.Checked Or .Option3Thumb.Checked)
+                 End With
+             End Sub)
     End Sub
 End Class

@@ -1,3 +1,5 @@
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' Runs each test body on its own STA thread. My.Forms is per thread, so the body gets a fresh
 ''' Form1 (and AdvancedOptions, PreviewWindow) as the program itself creates them.
@@ -5,6 +7,7 @@
 Module TestHost
     Sub OnUI(ByVal body As Action)
         Dim failure As Exception = Nothing
+        If GetAllSettings("AutoHDR", "User") IsNot Nothing Then DeleteSetting("AutoHDR") ' each test starts from the defaults
         Dim t As New Thread(Sub()
                                 Try
                                     body()
