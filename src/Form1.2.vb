@@ -194,6 +194,7 @@ Partial Public Class Form1
         'When an HDRFile is loaded here the name space for working with the bitmap used to build the HDR image is set, and the preview bitmap is built
         IntroBox.Visible = False
         ZoomButton.Visible = True
+        InfoButton.Visible = True : InfoButton.Enabled = True
         ' Option Compare Text makes this path comparison case-insensitive. Reloading the same file
         ' only restores the display from InputData(0); labels, resizing and preview are not
         ' redone.

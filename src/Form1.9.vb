@@ -768,6 +768,7 @@ Partial Public Class Form1
 
     Private Sub ZoomButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ZoomButton.Click
         bZoom = Not bZoom
+        CurrentData = 0 ' the zoomed view crops the main image
         UpdateView(False, 0.5, 0.5)
     End Sub
 

@@ -5,9 +5,9 @@
 ''' Form1 (and AdvancedOptions, PreviewWindow) as the program itself creates them.
 ''' </summary>
 Module TestHost
-    Sub OnUI(ByVal body As Action)
+    Sub OnUI(ByVal body As Action, Optional ByVal bKeepSettings As Boolean = False)
         Dim failure As Exception = Nothing
-        If GetAllSettings("AutoHDR", "User") IsNot Nothing Then DeleteSetting("AutoHDR") ' each test starts from the defaults
+        If Not bKeepSettings AndAlso GetAllSettings("AutoHDR", "User") IsNot Nothing Then DeleteSetting("AutoHDR") ' a test starts from the defaults
         Dim t As New Thread(Sub()
                                 Try
                                     body()
@@ -25,6 +25,11 @@ Module TestHost
         Return AutoHDR.My.MyProject.Forms.Form1
     End Function
 
+    ''' <summary>Raises a control's event (sEvent: "MouseDown", ...) as a user's action does.</summary>
+    Sub Raise(ByVal c As Control, ByVal sEvent As String, ByVal e As EventArgs)
+        GetType(Control).GetMethod("On" & sEvent, BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, {e.GetType()}, Nothing).Invoke(c, {e})
+    End Sub
+
     ''' <summary>Calls a private member of o (a method) by name.</summary>
     Function CallPrivate(ByVal o As Object, ByVal sName As String, ParamArray args() As Object) As Object
         Return o.GetType().GetMethod(sName, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).Invoke(o, args)
@@ -33,6 +38,27 @@ Module TestHost
     ''' <summary>Reads a private field of o by name.</summary>
     Function Field(ByVal o As Object, ByVal sName As String) As Object
         Return o.GetType().GetField(sName, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance Or BindingFlags.Static).GetValue(o)
+    End Function
+
+    ''' <summary>
+    ''' Answers the message boxes that come up from now on with aReplies, in turn, and collects their
+    ''' captions.
+    ''' </summary>
+    Function AnswerMessages(ByVal ParamArray aReplies() As DialogResult) As List(Of String)
+        Dim aCaptions As New List(Of String)
+        Dim aTimer As New Windows.Forms.Timer With {.Interval = 50}
+        AddHandler aTimer.Tick, Sub()
+                                    For Each aForm As Form In Application.OpenForms
+                                        If aForm.GetType().Name = "MessageBoxForm" Then
+                                            aCaptions.Add(aForm.Text)
+                                            aForm.DialogResult = aReplies(aCaptions.Count - 1)
+                                            If aCaptions.Count = aReplies.Length Then aTimer.Stop()
+                                            Exit For
+                                        End If
+                                    Next
+                                End Sub
+        aTimer.Start()
+        Return aCaptions
     End Function
 
     ''' <summary>A folder of its own for a test's files.</summary>

@@ -50,22 +50,19 @@ Public Class TiffTests
              End Sub)
     End Sub
 
-    <Fact(Skip:="blocks on a MsgBox until SaveTiffImage (Form1.3.vb) is mended")>
+    <Fact>
     Public Sub SavedTiffOpensWithTheSamePicture()
         OnUI(Sub()
                  Dim f As AutoHDR.Form1 = MainForm()
-                 Load(f, Data("rgb16.tif"))
-                 Dim aBefore(19)() As Integer
-                 For i = 0 To 19
-                     aBefore(i) = Pixel(f, i Mod 5, i \ 5)
-                 Next
+                 CoreTests.Open(f, Data("rgb16.tif"))
+                 f.ProcessButton.PerformClick()
+                 Dim aResult = f.OutputData(0).pixRGB.Take(20).ToArray()
                  Dim sFile As String = Path.Combine(TempDir(), "saved.tif")
                  f.SaveFileDialog1.FilterIndex = 4
                  f.SaveImage(sFile, "")
                  Load(f, sFile)
-                 For i = 0 To 19
-                     Assert.Equal(aBefore(i), Pixel(f, i Mod 5, i \ 5))
-                 Next
+                 Assert.Equal(aResult, f.InputData(0).pixRGB.Take(20).ToArray())
+                 Assert.NotEqual(aResult, Enumerable.Repeat(aResult(0), 20).ToArray())
              End Sub)
     End Sub
 
