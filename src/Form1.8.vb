@@ -429,9 +429,10 @@ Partial Public Class Form1
         ' From here on errors are skipped, including the one HDRFiles(0) would raise if the drop
         ' produced no files.
         On Error Resume Next
-        Dim dropData As DataObject = e.Data
-        For i As Integer = 0 To dropData.GetFileDropList().Count - 1
-            HDRFiles.Add(New HDRFile(dropData.GetFileDropList()(i)))
+        ' The file names, as Mono's drops hand them over: its GetFileDropList cannot read them.
+        Dim dropData As String() = e.Data.GetData(DataFormats.FileDrop)
+        For i As Integer = 0 To dropData.Length - 1
+            HDRFiles.Add(New HDRFile(dropData(i)))
         Next
         LoadItem(HDRFiles(0))
         Dim tskThumbnails As New Task(AddressOf LoadThumbnails)

@@ -53,7 +53,7 @@ Public Class SettingsTests
                  f.SaveFileDialog1.FilterIndex = 1
                  f.SaveImage(Replace(CallPrivate(f, "GetNewFilename", aFiles(0), False), "<ext>", "jpg"), CallPrivate(f, "GetNewFilename", aFiles(0), True))
                  Dim sSaved As String = Path.Combine(sDir, "1-photo.jpg")
-                 Using aSaved As New Bitmap(sSaved), aThumb As New Bitmap(Path.Combine(sDir, "photo-t.jpg"))
+                 Using aSaved As New Bitmap(sSaved), aThumb As New Bitmap(Directory.GetFiles(sDir, "photo-t.*").Single())
                      Assert.Equal(New Size(80, 60), aSaved.Size)
                      Assert.Equal(New Size(40, 30), aThumb.Size)
                  End Using

@@ -14,6 +14,9 @@ Module TestHost
                                 Catch ex As Exception
                                     failure = ex
                                 End Try
+                                For Each aForm As Form In Application.OpenForms.Cast(Of Form)().ToArray()
+                                    aForm.Dispose() ' no form outlives its test: Application.Exit would close it with prompts
+                                Next
                             End Sub)
         t.SetApartmentState(ApartmentState.STA)
         t.Start()

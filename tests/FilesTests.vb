@@ -1,0 +1,132 @@
+Public Class FilesTests
+    Private Shared Function Options() As AutoHDR.AdvancedOptions
+        Return AutoHDR.My.MyProject.Forms.AdvancedOptions
+    End Function
+
+    ''' <summary>A grey scene with a dark bar whose left edge is at x = 300 + nShift.</summary>
+    Private Shared Function Scene(ByVal sDir As String, ByVal sName As String, ByVal nShift As Integer, ByVal nLevel As Integer) As String
+        Dim sFile As String = Path.Combine(sDir, sName)
+        Using aBitmap As New Bitmap(800, 600), g As Graphics = Graphics.FromImage(aBitmap)
+            g.Clear(Color.FromArgb(nLevel, nLevel, nLevel))
+            g.FillRectangle(Brushes.Black, 300 + nShift, 100, 120, 280)
+            g.FillRectangle(Brushes.White, 150 + nShift, 200, 60, 60)
+            aBitmap.Save(sFile, Imaging.ImageFormat.Png)
+        End Using
+        Return sFile
+    End Function
+
+    Private Shared Function Mean(ByVal aBitmap As Bitmap) As Double
+        Dim nSum As Double
+        For y As Integer = 0 To aBitmap.Height - 1
+            For x As Integer = 0 To aBitmap.Width - 1
+                nSum += aBitmap.GetPixel(x, y).G
+            Next
+        Next
+        Return nSum / (aBitmap.Width * aBitmap.Height)
+    End Function
+
+    <Fact>
+    Public Sub DroppedFileLoadsLikeAnOpenedOne()
+        OnUI(Sub()
+                 Dim f As AutoHDR.Form1 = MainForm()
+                 f.Show()
+                 Dim aData As New DataObject(DataFormats.FileDrop, New String() {CoreTests.sPhoto})
+                 Raise(f.IntroBox, "DragDrop", New DragEventArgs(aData, 0, 10, 10, DragDropEffects.All, DragDropEffects.Move))
+                 Assert.Equal(CoreTests.sPhoto, f.FileNameLbl.Text)
+                 Assert.Equal("f/2.8", f.ApertureLbl.Text)
+                 Assert.False(f.IntroBox.Visible)
+             End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub PasteLoadsTheClipboardImageAndCopyPutsTheResultThere()
+        OnUI(Sub()
+                 Dim f As AutoHDR.Form1 = MainForm()
+                 f.Show()
+                 AutoHDR.My.MyProject.Computer.Clipboard.SetImage(New Bitmap(CoreTests.sPhoto))
+                 f.PasteToolStripMenuItem.PerformClick()
+                 Dim aFiles As List(Of AutoHDR.Form1.HDRFile) = Field(f, "HDRFiles")
+                 Assert.Equal("Untitled.bmp", aFiles.Single().InputFile)
+                 Assert.Equal(320, CInt(f.nResizedW))
+                 f.ProcessButton.PerformClick()
+                 f.CopyToolStripMenuItem.PerformClick()
+                 Dim aCopy As Bitmap = AutoHDR.My.MyProject.Computer.Clipboard.GetImage()
+                 Assert.Equal(CoreTests.Result().GetPixel(100, 100), aCopy.GetPixel(100, 100))
+             End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub BatchProcessSavesEachFileByThePattern()
+        OnUI(Sub()
+                 Dim sDir As String = TempDir(), sOut As String = TempDir()
+                 Options().MainDir.Text = sOut
+                 Options().MainName.Text = "<n>-<name>.<ext>"
+                 Dim f As AutoHDR.Form1 = MainForm()
+                 CoreTests.Open(f, Scene(sDir, "a.png", 0, 120), Scene(sDir, "b.png", 0, 60), Scene(sDir, "c.png", 0, 180))
+                 f.ProcessButton.PerformClick()
+                 Assert.Equal({"1-a.jpg", "2-b.jpg", "3-c.jpg"}, Directory.GetFiles(sOut).Select(Function(s) Path.GetFileName(s).ToLower()).OrderBy(Function(s) s))
+             End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub SaveWritesEachFormatResizedWithThumbnail()
+        OnUI(Sub()
+                 Dim sOut As String = TempDir()
+                 Options().Resize2After.Checked = True
+                 Options().MaximumWidthAfter.Text = "160"
+                 Options().ThumbnailBox.Checked = True
+                 Options().MaximumWidthThumb.Text = "40"
+                 Options().MaximumHeightThumb.Text = "40"
+                 Dim f As AutoHDR.Form1 = MainForm()
+                 CoreTests.Open(f, CoreTests.sPhoto)
+                 f.ProcessButton.PerformClick()
+                 For n As Integer = 1 To 4
+                     Dim sFile As String = Path.Combine(sOut, "out" & n & ".img")
+                     f.SaveFileDialog1.FilterIndex = n
+                     f.SaveImage(sFile, Path.Combine(sOut, "thumb.<ext>"))
+                     If n = 4 Then Exit For ' Mono cannot read a 48-bit TIFF: its header is checked below
+                     Using aSaved As New Bitmap(sFile)
+                         Assert.Equal(New Size(160, 120), aSaved.Size)
+                         Assert.InRange(Mean(aSaved) - Mean(CoreTests.Result()), -4, 4)
+                     End Using
+                 Next
+                 Dim aTiff() As Byte = File.ReadAllBytes(Path.Combine(sOut, "out4.img"))
+                 Assert.Equal({16, 16, 16}, {BitConverter.ToUInt16(aTiff, 110), BitConverter.ToUInt16(aTiff, 112), BitConverter.ToUInt16(aTiff, 114)})
+                 Using aThumb As New Bitmap(Directory.GetFiles(sOut, "thumb.*").Single())
+                     Assert.Equal(New Size(40, 30), aThumb.Size)
+                 End Using
+             End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub AlignAndMergeLinesUpShiftedExposures()
+        OnUI(Sub()
+                 Dim sDir As String = TempDir()
+                 Dim f As AutoHDR.Form1 = MainForm()
+                 Dim aFiles = CoreTests.Open(f, Scene(sDir, "dark.png", -3, 60), Scene(sDir, "mid.png", 0, 120), Scene(sDir, "light.png", 4, 180))
+                 Dim aAnswered = AnswerMessages(DialogResult.Yes)
+                 f.HDRIButton.PerformClick()
+                 Assert.Equal("Untitled.bmp", aFiles.Single().InputFile)
+                 ' The bar's left edge is one sharp step in the merged picture, not three.
+                 Dim aMerged As Bitmap = AutoHDR.Form1.aOriginalBitmap
+                 Dim nSteps As Integer = 0
+                 For x As Integer = 250 To 350
+                     If Math.Abs(CInt(aMerged.GetPixel(x, 240).G) - aMerged.GetPixel(x + 1, 240).G) > 10 Then nSteps += 1
+                 Next
+                 Assert.InRange(nSteps, 1, 2)
+             End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ClosingWithAProcessedUnsavedImageAsksFirst()
+        OnUI(Sub()
+                 Dim f As AutoHDR.Form1 = MainForm()
+                 CoreTests.Open(f, CoreTests.sPhoto)
+                 f.ProcessButton.PerformClick()
+                 Dim aAnswered = AnswerMessages(DialogResult.Cancel)
+                 f.Close()
+                 Assert.Equal({"Unsaved Images"}, aAnswered)
+                 Assert.True(f.Visible)
+             End Sub)
+    End Sub
+End Class
