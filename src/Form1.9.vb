@@ -845,28 +845,39 @@ Partial Public Class Form1
     End Sub
 
     ''' <summary>
-    ''' Draws the luminance histograms of the current original and of the result (the original
-    ''' until it has been processed) and shows them.
+    ''' Draws the luminance histograms of the current original and of the result (a copy of the
+    ''' original until it has been processed), for the main image or for the preview, and shows them.
     ''' </summary>
     Private Sub BuildHistograms()
-        Dim aResult As ImageData = InputData(CurrentData)
-        If (CurrentData = 0 And bFullProcessed) Or (CurrentData <> 0 And bPreviewProcessed) Then aResult = OutputData(CurrentData)
-        DrawHistogram(InputData(CurrentData), aHistogramOriginalBitmap)
-        DrawHistogram(aResult, aHistogramBitmap)
+        If CurrentData = 0 Then
+            DrawHistogram(aOriginalBitmap, aHistogramOriginalBitmap)
+            DrawHistogram(aNewBitmap, aHistogramBitmap)
+        Else
+            DrawHistogram(aOriginalPreviewBitmap, aHistogramOriginalBitmap)
+            DrawHistogram(aPreviewBitmap, aHistogramBitmap)
+        End If
         OriginalHistogram.Image = aHistogramOriginalBitmap
         NewHistogram.Image = aHistogramBitmap
         OriginalHistogram.Refresh()
         NewHistogram.Refresh()
     End Sub
 
-    Private Sub DrawHistogram(ByVal data As ImageData, ByVal aBitmap As Bitmap)
+    ''' <summary>
+    ''' Counts the 24-bit aSource's pixels by luminance into nBigHistogram and draws them as columns.
+    ''' </summary>
+    Private Sub DrawHistogram(ByVal aSource As Bitmap, ByVal aBitmap As Bitmap)
         Dim nColumns(aBitmap.Width - 1) As Double
+        Dim nPos As Long
         Array.Clear(nBigHistogram, 0, nBigHistogram.Length)
-        For i As Integer = 0 To data.PixCount - 1
-            With data.pixRGB(i)
-                nBigHistogram(cap(0.299 * .R + 0.587 * .G + 0.114 * .B, 0, nArraySize, False)) += 1
-            End With
+        LockBitmap(aSource)
+        For y As Integer = 0 To aSource.Height - 1
+            nPos = y * g_RowSizeBytes
+            For x As Integer = 0 To aSource.Width - 1
+                nBigHistogram(CInt((0.299 * g_PixBytes(nPos + 2) + 0.587 * g_PixBytes(nPos + 1) + 0.114 * g_PixBytes(nPos)) * nScaleResolution)) += 1
+                nPos += 3
+            Next
         Next
+        UnlockBitmap(aSource)
         BigTotal = 1
         For i As Integer = 0 To nArraySize
             nColumns(i * aBitmap.Width \ (nArraySize + 1)) += nBigHistogram(i)

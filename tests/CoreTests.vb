@@ -73,13 +73,16 @@ Public Class CoreTests
     End Sub
 
     <Fact>
-    Public Sub OpenPngWithoutExifShowsDashes()
+    Public Sub OpenPngAfterAProcessedJpegShowsDashes()
         OnUI(Sub()
                  Dim sFile As String = Path.Combine(TempDir(), "plain.png")
-                 Using aBitmap As New Bitmap(80, 60)
+                 Using aBitmap As New Bitmap(400, 300)
                      aBitmap.Save(sFile, Imaging.ImageFormat.Png)
                  End Using
                  Dim f As AutoHDR.Form1 = MainForm()
+                 Open(f, sPhoto)
+                 f.ProcessButton.PerformClick()
+                 CType(Field(f, "HDRFiles"), List(Of AutoHDR.Form1.HDRFile)).Clear()
                  Open(f, sFile)
                  Assert.Equal({"---", "---", "---", "---"}, {f.ISOLbl.Text, f.ApertureLbl.Text, f.ShutterLbl.Text, f.CompensationLbl.Text})
              End Sub)
