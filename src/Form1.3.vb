@@ -449,6 +449,9 @@ Partial Public Class Form1
                 ' gives 0.6 + 0.12 = 0.72.
                 saturation = cap(saturation - saturation * (lumDistance - newLumDistance), 0, 1, False)
                 HSLtoRGB(pixR, pixG, pixB, hue, saturation, newLuminance)
+                AverageR(tx, ty) = pixR * 255
+                AverageG(tx, ty) = pixG * 255
+                AverageB(tx, ty) = pixB * 255
 
             Next ty
         Next tx
@@ -539,16 +542,17 @@ Partial Public Class Form1
                 End If
             Next
 
-            ' Layout: 8-byte header, directory at offset 8 ending at 110, bits-per-sample values
-            ' at 110, strip offsets at 116, then the pixels.
+            ' Layout: 8-byte header, directory at offset 8 ending at 122, bits-per-sample values
+            ' at 122, strip offsets at 128, strip byte counts after them, then the pixels.
             nSize += 2 'byte order
             nSize += 2 'magic number
             nSize += 4 'offset of first directory
             nSize += 2 'number of tags
-            nSize += 96 '8 tags of 12 bytes
+            nSize += 108 '9 tags of 12 bytes
             nSize += 4 'offset of next directory
             nSize += 6 'bits per sample
             nSize += nSaveH * 4 'strip offsets
+            nSize += nSaveH * 4 'strip byte counts
             nSize += nSaveW * nSaveH * 6 'pixel data
 
             ' An upper bound of nSize gives nSize + 1 bytes, and all of them are written. CInt
@@ -559,7 +563,7 @@ Partial Public Class Form1
             PutString(sByteOrder)
             PutUShort(42)
             PutULong(8)
-            PutUShort(8)
+            PutUShort(9)
 
             'ImageWidth
             PutUShort(256)
@@ -581,8 +585,8 @@ Partial Public Class Form1
             PutUShort(258)
             PutUShort(3)
             PutULong(3)
-            ' Written at offset 42, so 42 + 68 = 110, where the three 16s go.
-            PutULong(CULng(nPointer + 68))
+            ' Written at offset 42, so 42 + 80 = 122, where the three 16s go.
+            PutULong(CULng(nPointer + 80))
 
             'Compression
             PutUShort(259)
@@ -605,8 +609,8 @@ Partial Public Class Form1
             ' Type 4 is LONG: one 4-byte offset per row.
             PutUShort(4)
             PutULong(CULng(nSaveH))
-            ' Written at offset 78, so 78 + 38 = 116, the start of the offset table.
-            PutULong(CULng(nPointer + 38))
+            ' Written at offset 78, so 78 + 50 = 128, the start of the offset table.
+            PutULong(CULng(nPointer + 50))
 
             'SamplesPerPixel
             PutUShort(277)
@@ -622,6 +626,13 @@ Partial Public Class Form1
             PutUShort(1)
             PutUShort(0)
 
+            'StripByteCounts
+            PutUShort(279)
+            PutUShort(4)
+            PutULong(CULng(nSaveH))
+            ' Written at offset 114: the counts follow the offset table at 128.
+            PutULong(CULng(nPointer + 14 + nSaveH * 4))
+
             ' 0 means there is no further directory.
             PutULong(0)
 
@@ -630,11 +641,14 @@ Partial Public Class Form1
             PutUShort(16)
 
             nRowLength = CULng(6 * nSaveW)
-            ' Pixels follow the offset table. For example, 100 rows start at 116 + 400 = 516, with
-            ' each row 6 * nSaveW bytes further on.
-            nDataStart = CULng(nPointer) + CULng(nSaveH * 4)
+            ' Pixels follow the offset and count tables. For example, 100 rows start at
+            ' 128 + 800 = 928, with each row 6 * nSaveW bytes further on.
+            nDataStart = CULng(nPointer) + CULng(nSaveH * 8)
             For nStrip = 1 To nSaveH
                 PutULong(nDataStart + (nStrip - 1) * nRowLength)
+            Next nStrip
+            For nStrip = 1 To nSaveH
+                PutULong(nRowLength)
             Next nStrip
 
             For nRow = 0 To nSaveH - 1

@@ -422,7 +422,7 @@ Partial Public Class Form1
                 InDir = InDir & newDir
             End If
         End If
-        If FileIO.FileSystem.DirectoryExists(InDir) = False Then FileIO.FileSystem.CreateDirectory(InDir)
+        If InDir <> "" AndAlso FileIO.FileSystem.DirectoryExists(InDir) = False Then FileIO.FileSystem.CreateDirectory(InDir)
 
         FileName = InDir & FileName
         Return FileName

@@ -197,10 +197,10 @@ Partial Public Class Form1
                 'Resizing, should maintain original aspect ratio
                 If nSaveH / height > nSaveW / width Then
                     nSaveW = Math.Min(nSaveW, (height * nSaveW) / nSaveH)
-                    nSaveH = height
+                    nSaveH = Math.Min(nSaveH, height)
                 Else
                     nSaveH = Math.Min(nSaveH, (width * nSaveH) / nSaveW)
-                    nSaveW = width
+                    nSaveW = Math.Min(nSaveW, width)
                 End If
             ElseIf AdvancedOptions.Resize2After.Checked Then
                 ' With only one limit set, the image is shrunk only when it exceeds that limit,

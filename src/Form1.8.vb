@@ -444,6 +444,7 @@ Partial Public Class Form1
             If AdvancedOptions.AutoPreview.Checked Then
                 PreProcess(True)
                 Process(1)
+                PreviewWindow.Show()
             End If
         End If
         DisableButtons(False)
@@ -483,6 +484,7 @@ Partial Public Class Form1
                 PreProcess(True)
                 If AdvancedOptions.AutoPreview.Checked Then
                     Process(1)
+                    PreviewWindow.Show()
                 End If
             End If
             DisableButtons(False)

@@ -648,6 +648,7 @@ Partial Public Class Form1
             If AdvancedOptions.AutoPreview.Checked Then
                 PreProcess(True)
                 Process(1)
+                PreviewWindow.Show()
             End If
 
             DisableButtons(False)
@@ -802,7 +803,7 @@ Partial Public Class Form1
 
     Private Sub InfoButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles InfoButton.Click
         MsgBox(FileNameLbl.Text & vbCrLf & "Original size: " & nOriginalWidth & " x " & nOriginalHeight & vbCrLf & "Working size: " & nResizedW & " x " & nResizedH & vbCrLf & _
-               "ISO: " & Trim(ISOLbl.Text) & vbCrLf & "Aperture: " & ApertureLbl.Text & vbCrLf & "Shutter: " & ShutterLbl.Text & vbCrLf & "Compensation: " & CompensationLbl.Text, MsgBoxStyle.OkOnly, "More Info")
+               "ISO: " & ISOLbl.Text.Trim() & vbCrLf & "Aperture: " & ApertureLbl.Text & vbCrLf & "Shutter: " & ShutterLbl.Text & vbCrLf & "Compensation: " & CompensationLbl.Text, MsgBoxStyle.OkOnly, "More Info")
     End Sub
 
     ''' <summary>

@@ -3,13 +3,13 @@ Public Class FilesTests
         Return AutoHDR.My.MyProject.Forms.AdvancedOptions
     End Function
 
-    ''' <summary>A grey scene with a dark bar whose left edge is at x = 300 + nShift.</summary>
+    ''' <summary>A grey scene with a dark bar whose left edge is at x = 300 + nShift, and a square that is white at the brightest exposure.</summary>
     Private Shared Function Scene(ByVal sDir As String, ByVal sName As String, ByVal nShift As Integer, ByVal nLevel As Integer) As String
         Dim sFile As String = Path.Combine(sDir, sName)
         Using aBitmap As New Bitmap(800, 600), g As Graphics = Graphics.FromImage(aBitmap)
             g.Clear(Color.FromArgb(nLevel, nLevel, nLevel))
             g.FillRectangle(Brushes.Black, 300 + nShift, 100, 120, 280)
-            g.FillRectangle(Brushes.White, 150 + nShift, 200, 60, 60)
+            g.FillRectangle(New SolidBrush(Color.FromArgb(nLevel + 75, nLevel + 75, nLevel + 75)), 150 + nShift, 200, 60, 60)
             aBitmap.Save(sFile, Imaging.ImageFormat.Png)
         End Using
         Return sFile
@@ -52,6 +52,11 @@ Public Class FilesTests
                  f.CopyToolStripMenuItem.PerformClick()
                  Dim aCopy As Bitmap = AutoHDR.My.MyProject.Computer.Clipboard.GetImage()
                  Assert.Equal(CoreTests.Result().GetPixel(100, 100), aCopy.GetPixel(100, 100))
+                 ' Save, with no output folder set, offers the pattern's name and writes where the dialog says.
+                 Dim sFile As String = Path.Combine(TempDir(), "pasted.jpg")
+                 AnswerFileDialog(sFile)
+                 f.SaveButton.PerformClick()
+                 Assert.True(File.Exists(sFile))
              End Sub)
     End Sub
 
@@ -91,7 +96,19 @@ Public Class FilesTests
                      End Using
                  Next
                  Dim aTiff() As Byte = File.ReadAllBytes(Path.Combine(sOut, "out4.img"))
-                 Assert.Equal({16, 16, 16}, {BitConverter.ToUInt16(aTiff, 110), BitConverter.ToUInt16(aTiff, 112), BitConverter.ToUInt16(aTiff, 114)})
+                 ' Tag -> value of each directory entry; 258's and 279's values point at their tables.
+                 Dim aTags = Enumerable.Range(0, BitConverter.ToUInt16(aTiff, 8)).ToDictionary(Function(i) BitConverter.ToUInt16(aTiff, 10 + 12 * i), Function(i) CInt(BitConverter.ToUInt32(aTiff, 18 + 12 * i)))
+                 Assert.Equal({16, 16, 16}, {BitConverter.ToUInt16(aTiff, aTags(258)), BitConverter.ToUInt16(aTiff, aTags(258) + 2), BitConverter.ToUInt16(aTiff, aTags(258) + 4)})
+                 Assert.Equal(160 * 6, CInt(BitConverter.ToUInt32(aTiff, aTags(279) + 4 * 119))) ' the last of 120 rows
+                 ' With both limits, a picture within them keeps its size.
+                 Options().Resize3After.Checked = True
+                 Options().MaximumWidthAfter.Text = "1000"
+                 Options().MaximumHeightAfter.Text = "1200"
+                 f.SaveFileDialog1.FilterIndex = 1
+                 f.SaveImage(Path.Combine(sOut, "both.jpg"), Path.Combine(sOut, "thumb.<ext>"))
+                 Using aSaved As New Bitmap(Path.Combine(sOut, "both.jpg"))
+                     Assert.Equal(New Size(320, 240), aSaved.Size)
+                 End Using
                  Using aThumb As New Bitmap(Directory.GetFiles(sOut, "thumb.*").Single())
                      Assert.Equal(New Size(40, 30), aThumb.Size)
                  End Using
@@ -114,6 +131,8 @@ Public Class FilesTests
                      If Math.Abs(CInt(aMerged.GetPixel(x, 240).G) - aMerged.GetPixel(x + 1, 240).G) > 10 Then nSteps += 1
                  Next
                  Assert.InRange(nSteps, 1, 2)
+                 ' The square, the brightest part of every exposure, comes out white once the luminance is stretched.
+                 Assert.InRange(CInt(aMerged.GetPixel(178, 228).G), 231, 255)
              End Sub)
     End Sub
 

@@ -122,6 +122,12 @@ Public Class SettingsTests
                  Assert.True(o.AutoPreview.Checked)
                  Assert.True(AutoHDR.My.MyProject.Forms.PreviewWindow.Visible)
                  Assert.False(f.PreviewButton.Enabled)
+                 ' An image opened later shows its preview too, as after a restart the window starts hidden.
+                 AutoHDR.My.MyProject.Forms.PreviewWindow.Hide()
+                 AnswerMessages(DialogResult.No) ' the unprocessed image is not kept
+                 AnswerFileDialog(CoreTests.sPhoto)
+                 f.OpenButton.PerformClick()
+                 Assert.True(AutoHDR.My.MyProject.Forms.PreviewWindow.Visible)
              End Sub)
     End Sub
 

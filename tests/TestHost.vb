@@ -64,6 +64,23 @@ Module TestHost
         Return aCaptions
     End Function
 
+    ''' <summary>Types sFile into the next file dialog that comes up and presses its Open or Save button.</summary>
+    Sub AnswerFileDialog(ByVal sFile As String)
+        Dim aTimer As New Windows.Forms.Timer With {.Interval = 50}
+        AddHandler aTimer.Tick, Sub()
+                                    For Each aForm As Form In Application.OpenForms
+                                        If aForm.GetType().Name = "DialogForm" Then
+                                            aTimer.Stop()
+                                            Dim aControls = aForm.Controls.Cast(Of Control)()
+                                            aControls.OfType(Of ComboBox)().First(Function(c) c.DropDownStyle <> ComboBoxStyle.DropDownList).Text = sFile
+                                            aControls.OfType(Of Button)().First(Function(c) c.Text = "Open" Or c.Text = "Save").PerformClick()
+                                            Exit For
+                                        End If
+                                    Next
+                                End Sub
+        aTimer.Start()
+    End Sub
+
     ''' <summary>A folder of its own for a test's files.</summary>
     Function TempDir() As String
         Dim sDir As String = Path.Combine(Path.GetTempPath(), "autohdr-" & Guid.NewGuid().ToString("N"))
