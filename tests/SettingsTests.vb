@@ -83,18 +83,11 @@ Public Class SettingsTests
                  Dim o As AutoHDR.AdvancedOptions = AutoHDR.My.MyProject.Forms.AdvancedOptions
                  ' The left text is typed into the Watermarks dialog that the settings open, and a click
                  ' on its second preview (plain text) picks it.
-                 Dim aTimer As New Windows.Forms.Timer With {.Interval = 1}
-                 AddHandler aTimer.Tick, Sub()
-                                             aTimer.Stop()
-                                             For Each aForm As Form In Application.OpenForms
-                                                 If TypeOf aForm Is AutoHDR.Watermarks Then
-                                                     CType(aForm, AutoHDR.Watermarks).WatermarkText.Text = "LEFT"
-                                                     CallPrivate(CType(aForm, AutoHDR.Watermarks).Preview2, "OnClick", EventArgs.Empty)
-                                                     Exit For
-                                                 End If
-                                             Next
-                                         End Sub
-                 aTimer.Start()
+                 WhenFormOpens("Watermarks", Function(aForm)
+                                                 CType(aForm, AutoHDR.Watermarks).WatermarkText.Text = "LEFT"
+                                                 CallPrivate(CType(aForm, AutoHDR.Watermarks).Preview2, "OnClick", EventArgs.Empty)
+                                                 Return True
+                                             End Function)
                  CallPrivate(o.WMLeftButton, "OnClick", EventArgs.Empty)
                  Assert.Equal("LEFT", o.WMTextLeft.Text)
                  Dim sFile As String = Path.Combine(sDir, "out.jpg")

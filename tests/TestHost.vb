@@ -44,41 +44,44 @@ Module TestHost
     End Function
 
     ''' <summary>
+    ''' Hands each form of type sTypeName that comes up from now on to answer, until answer returns
+    ''' True.
+    ''' </summary>
+    Sub WhenFormOpens(ByVal sTypeName As String, ByVal answer As Func(Of Form, Boolean))
+        Dim aTimer As New Windows.Forms.Timer With {.Interval = 50}
+        AddHandler aTimer.Tick, Sub()
+                                    For Each aForm As Form In Application.OpenForms
+                                        If aForm.GetType().Name = sTypeName Then
+                                            If answer(aForm) Then aTimer.Stop()
+                                            Exit For
+                                        End If
+                                    Next
+                                End Sub
+        aTimer.Start()
+    End Sub
+
+    ''' <summary>
     ''' Answers the message boxes that come up from now on with aReplies, in turn, and collects their
     ''' captions.
     ''' </summary>
     Function AnswerMessages(ByVal ParamArray aReplies() As DialogResult) As List(Of String)
         Dim aCaptions As New List(Of String)
-        Dim aTimer As New Windows.Forms.Timer With {.Interval = 50}
-        AddHandler aTimer.Tick, Sub()
-                                    For Each aForm As Form In Application.OpenForms
-                                        If aForm.GetType().Name = "MessageBoxForm" Then
+        WhenFormOpens("MessageBoxForm", Function(aForm)
                                             aCaptions.Add(aForm.Text)
                                             aForm.DialogResult = aReplies(aCaptions.Count - 1)
-                                            If aCaptions.Count = aReplies.Length Then aTimer.Stop()
-                                            Exit For
-                                        End If
-                                    Next
-                                End Sub
-        aTimer.Start()
+                                            Return aCaptions.Count = aReplies.Length
+                                        End Function)
         Return aCaptions
     End Function
 
     ''' <summary>Types sFile into the next file dialog that comes up and presses its Open or Save button.</summary>
     Sub AnswerFileDialog(ByVal sFile As String)
-        Dim aTimer As New Windows.Forms.Timer With {.Interval = 50}
-        AddHandler aTimer.Tick, Sub()
-                                    For Each aForm As Form In Application.OpenForms
-                                        If aForm.GetType().Name = "DialogForm" Then
-                                            aTimer.Stop()
-                                            Dim aControls = aForm.Controls.Cast(Of Control)()
-                                            aControls.OfType(Of ComboBox)().First(Function(c) c.DropDownStyle <> ComboBoxStyle.DropDownList).Text = sFile
-                                            aControls.OfType(Of Button)().First(Function(c) c.Text = "Open" Or c.Text = "Save").PerformClick()
-                                            Exit For
-                                        End If
-                                    Next
-                                End Sub
-        aTimer.Start()
+        WhenFormOpens("DialogForm", Function(aForm)
+                                        Dim aControls = aForm.Controls.Cast(Of Control)()
+                                        aControls.OfType(Of ComboBox)().First(Function(c) c.DropDownStyle <> ComboBoxStyle.DropDownList).Text = sFile
+                                        aControls.OfType(Of Button)().First(Function(c) c.Text = "Open" Or c.Text = "Save").PerformClick()
+                                        Return True
+                                    End Function)
     End Sub
 
     ''' <summary>A folder of its own for a test's files.</summary>
