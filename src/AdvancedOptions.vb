@@ -47,7 +47,7 @@ Public Class AdvancedOptions
 
     ''' <summary>
     ''' One side's watermark settings. Numbers were saved with Str's leading space, which Val
-    ''' skips; the font style letters are B, I, U and S (Regular writes none).
+    ''' skips; the font style letters are B, I, U and S (Regular writes R, which adds none).
     ''' </summary>
     Private Sub ReadWatermark(ByVal sSide As String, ByRef nType As Integer, ByRef aColour As Color, ByRef aBrush As Brush, ByRef aFont As Font, ByRef sBitmap As String, ByRef aBmp As Bitmap)
         nType = Val(GetSetting("AutoHDR", "User", sSide & "WatermarkType", "6"))

@@ -248,8 +248,7 @@ Partial Public Class Form1
             BmpToRGB(aOriginalBitmap, FullImageData) 'transfer the data to the array
             ' Any failure in the EXIF reads, such as a missing tag, jumps to NEF and resets ISO to
             ' 0, so all four labels show "---" even if some values were already read. The handler
-            ' stays active for the rest of this procedure, so a later error, including one from
-            ' PreResize, also lands at NEF.
+            ' ends at GOOD, so a later error, such as one from PreResize, reaches the caller.
             On Error GoTo NEF 'If there are not EXIF properties jump to the code for Nikon NEF
             Dim aProp As System.Drawing.Imaging.PropertyItem
             Dim f1 As Short
@@ -258,9 +257,9 @@ Partial Public Class Form1
             aProp = aOriginalBitmap.GetPropertyItem(34855) 'Get the ISO
             Item.ISO = BitConverter.ToUInt16(aProp.Value, 0)
             aProp = aOriginalBitmap.GetPropertyItem(37380) 'Get the EC
-            ' Only the low 16 bits of the numerator are read, then divided by a fixed 100; a
-            ' stored 67 gives 0.67.
-            Item.EC = BitConverter.ToInt16(aProp.Value, 0) / 100
+            ' A signed rational: numerator at byte 0, denominator at byte 4; 67/100 and 2/3 both
+            ' give 0.67.
+            Item.EC = Math.Round(BitConverter.ToInt32(aProp.Value, 0) / BitConverter.ToInt32(aProp.Value, 4), 2)
             aProp = aOriginalBitmap.GetPropertyItem(33437) 'Get the f number
             ' The numerator is at byte 0 and the denominator at byte 4, reading the low 16 bits of
             ' each; 28 over 10 gives f/2.8.
@@ -278,7 +277,7 @@ Partial Public Class Form1
             End If
             GoTo GOOD
 NEF:        Item.ISO = 0 'We got to this spot with either a NEF file or a regular photo file that does not have EXIF info
-GOOD:       'The EXIF information has been recorded, we set the properties:
+GOOD:       On Error GoTo 0 'The EXIF information has been recorded, we set the properties:
         End If
         If Item.ISO > 0 Then
             ' Positive compensation gets an explicit "+". Negative values carry their own sign,

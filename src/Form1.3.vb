@@ -174,11 +174,10 @@ Partial Public Class Form1
                                 Next edgeY
                             Next edgeX
 
-                            ' The first candidate (-1, -1) always resets the minimum. Because the
-                            ' test is strictly less-than, ties keep the earlier candidate, so (0,
-                            ' 0) wins only with strictly fewer differences than every offset tried
-                            ' before it.
-                            If (NumEdges < MaxBitDiff) Or ((xi = -1) AndAlso (yi = -1)) Then
+                            ' The first candidate (-1, -1) always resets the minimum. Ties keep the
+                            ' earlier candidate, except that (0, 0) wins a tie, so content that
+                            ' matches equally at every offset is not moved.
+                            If (NumEdges < MaxBitDiff) Or ((xi = -1) AndAlso (yi = -1)) Or ((NumEdges = MaxBitDiff) AndAlso (xi = 0) AndAlso (yi = 0)) Then
                                 MaxBitDiff = NumEdges
                                 iXOffset = xi
                                 iYOffset = yi
@@ -253,7 +252,7 @@ Partial Public Class Form1
                                         Next subEdgeY
                                     Next subEdgeX
 
-                                    If (MaskEdges < MaxMask) Or ((xi = -1) AndAlso (yi = -1)) Then
+                                    If (MaskEdges < MaxMask) Or ((xi = -1) AndAlso (yi = -1)) Or ((MaskEdges = MaxMask) AndAlso (xi = 0) AndAlso (yi = 0)) Then
                                         MaxMask = MaskEdges
                                         iSubXOffset = xi
                                         iSubYOffset = yi
@@ -261,12 +260,13 @@ Partial Public Class Form1
                                 Next yi
                             Next xi
 
-                            ' A perfect match (no differing cells) ends refinement at once.
+                            ' The chosen step is taken; a perfect match (no differing cells) then
+                            ' ends refinement at once.
+                            shiftX += iSubXOffset * DiffMap
+                            shiftY += iSubYOffset * DiffMap
                             If MaxMask = 0 Then
                                 DiffMap = 0
                             Else
-                                shiftX += iSubXOffset * DiffMap
-                                shiftY += iSubYOffset * DiffMap
                                 If (iSubXOffset = 0 AndAlso iSubYOffset = 0) Or (Math.Abs(shiftX) > 64) Or (Math.Abs(shiftY) > 64) Then
                                     DiffMap = CInt(DiffMap / 2)
                                 End If

@@ -588,9 +588,9 @@ Partial Public Class Form1
                     Input2(0) = Input1(0) * XYZtoProPhotoRGB(0, 0) + Input1(1) * XYZtoProPhotoRGB(0, 1) + Input1(2) * XYZtoProPhotoRGB(0, 2)
                     Input2(1) = Input1(0) * XYZtoProPhotoRGB(1, 0) + Input1(1) * XYZtoProPhotoRGB(1, 1) + Input1(2) * XYZtoProPhotoRGB(1, 2)
                     Input2(2) = Input1(0) * XYZtoProPhotoRGB(2, 0) + Input1(1) * XYZtoProPhotoRGB(2, 1) + Input1(2) * XYZtoProPhotoRGB(2, 2)
-                    Output(0) = Input2(0) * 1.3459433009 + Input2(1) * -0.5445988695 + Input2(2) * 0
-                    Output(1) = Input2(0) * -0.2556075093 + Input2(1) * 1.5081673177 + Input2(2) * 0
-                    Output(2) = Input2(0) * -0.0511117659 + Input2(1) * 0.0205351416 + Input2(2) * 1.2118127507
+                    Output(0) = Input2(0) * 1.3459433009 + Input2(1) * -0.2556075093 + Input2(2) * -0.0511117659
+                    Output(1) = Input2(0) * -0.5445988695 + Input2(1) * 1.5081673177 + Input2(2) * 0.0205351416
+                    Output(2) = Input2(0) * 0 + Input2(1) * 0 + Input2(2) * 1.2118127507
 
                     ' Convert ProPhoto RGB to HSL
                     RGBtoHSL(cap(CSng(Output(0) / 255), 0, 1, False), cap(CSng(Output(1) / 255), 0, 1, False), cap(CSng(Output(2) / 255), 0, 1, False), H, S, L)
@@ -653,9 +653,9 @@ Partial Public Class Form1
 
                     Output(0) = Output(0) * 255 : Output(1) = Output(1) * 255 : Output(2) = Output(2) * 255
 
-                    Input2(0) = Output(0) * 0.797675 + Output(1) * 0.28804 + Output(2) * 0
-                    Input2(1) = Output(0) * 0.135192 + Output(1) * 0.711874 + Output(2) * 0
-                    Input2(2) = Output(0) * 0.0313534 + Output(1) * 0.00086 + Output(2) * 0.82521
+                    Input2(0) = Output(0) * 0.797675 + Output(1) * 0.135192 + Output(2) * 0.0313534
+                    Input2(1) = Output(0) * 0.28804 + Output(1) * 0.711874 + Output(2) * 0.00086
+                    Input2(2) = Output(0) * 0 + Output(1) * 0 + Output(2) * 0.82521
 
                     Output2(0) = Input2(0) * 3.1338561 + Input2(1) * -1.6168667 + Input2(2) * -0.4906146
                     Output2(1) = Input2(0) * -0.9787684 + Input2(1) * 1.91614154 + Input2(2) * 0.033454
@@ -775,6 +775,7 @@ DecodeFailed:
                 Else
                     Pel2 = RowBuf(Col).ComponentType(0) << Pt
                 End If
+                If DNGRow + DNGsubrow < FullImageData.H AndAlso DNGCol + Col < FullImageData.W Then FullImageData.pixRGB((DNGRow + DNGsubrow) * FullImageData.W + DNGCol + Col).R = CUShort(Pel2)
             Next
         Else
             With FullImageData

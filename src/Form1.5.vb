@@ -883,9 +883,9 @@ ContinueProcessing:
                 .ListEnd = capInt(.ListEnd * 2, .ListEnd + 1000, .ListEnd + 1000000) 'Exponential reallocation (memory manager could be overloaded without this)
                 ReDim Preserve .Pixels(.ListEnd)
             End If
-            If nList(nPos) <> 0 Then
+            If nList(nPos) <> 0 Then 'nList holds the bucket + 1, so 0 means in no list
                 'Take the pixel out of the list it is in now
-                With PixelLists(nList(nPos))
+                With PixelLists(nList(nPos) - 1)
                     If nPosition(nPos) = .Length - 1 Then
                         .Length = .Length - 1
                     Else
@@ -895,7 +895,7 @@ ContinueProcessing:
                     End If
                 End With
             End If
-            nList(nPos) = nB
+            nList(nPos) = nB + 1
             nPosition(nPos) = .Length
             .Pixels(.Length) = nPos
             .Length = .Length + 1

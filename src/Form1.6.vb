@@ -519,7 +519,7 @@ Partial Public Class Form1
             For r = 1 To nRotations - 1
                 x0 = 6.28 * (t - 8) / (nSpreads - 9) + 6.28 * r / nRotations
                 SpreadOffsets(r).x(t) = (SpreadOffsets(0).x(t) * Math.Cos(x0)) - (SpreadOffsets(0).y(t) * Math.Sin(x0))
-                SpreadOffsets(r).y(t) = (SpreadOffsets(0).y(t) * Math.Sin(x0)) + (SpreadOffsets(0).x(t) * Math.Cos(x0))
+                SpreadOffsets(r).y(t) = (SpreadOffsets(0).x(t) * Math.Sin(x0)) + (SpreadOffsets(0).y(t) * Math.Cos(x0))
             Next
         Next
 

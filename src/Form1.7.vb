@@ -5,7 +5,7 @@ Partial Public Class Form1
 
     Const PresetDefault As String = "5555555"
     Const PresetSharp As String = "7552257"
-    Const PresetVerySharp As String = "855335A"""
+    Const PresetVerySharp As String = "855335A"
     Const PresetArchitecture As String = "A456357"
     Const PresetLandscape As String = "3565553"
     Const PresetMacro As String = "3668857"
@@ -134,10 +134,10 @@ Partial Public Class Form1
                     imageFormat = System.Drawing.Imaging.ImageFormat.Gif
                 End If
 
-                SaveImage(sNewFilename, sNewThumbFilename)
-
-                HDRFile.OutputFile = sNewFilename
-                HDRFile.Saved = True
+                If SaveImage(sNewFilename, sNewThumbFilename) Then
+                    HDRFile.OutputFile = sNewFilename
+                    HDRFile.Saved = True
+                End If
             End If
 
             If CurrentData = 0 Then
@@ -183,7 +183,7 @@ Partial Public Class Form1
         Next j
         Return Nothing
     End Function
-    Public Sub SaveImage(ByVal sNewFilename As String, ByVal sNewThumbFilename As String)
+    Public Function SaveImage(ByVal sNewFilename As String, ByVal sNewThumbFilename As String) As Boolean
         Try
             ProgressLabel.Text = "Saving..." & sNewFilename
             ProgressLabel.Invalidate()
@@ -518,12 +518,13 @@ Partial Public Class Form1
             ProgressLabel.Text = "Saved in " & sNewFilename
             ProgressLabel.Invalidate()
             System.GC.Collect()
+            SaveImage = True
         Catch ex As Exception
             MsgBox(ex.ToString, , "An error occured during saving...")
             DisableButtons(False)
-            Exit Sub
+            Exit Function
         End Try
-    End Sub
+    End Function
 
     ''' <summary>
     ''' Saves the single loaded image through a dialog. Batches are saved in Process instead.
@@ -580,10 +581,9 @@ Partial Public Class Form1
         myStringReturned = SaveFileDialog1.ShowDialog
         If myStringReturned = DialogResult.OK Then
             sNewFilename = SaveFileDialog1.FileName
-            SaveImage(sNewFilename, sNewThumbFilename)
+            If SaveImage(sNewFilename, sNewThumbFilename) Then HDRFiles(0).Saved = True
         End If
 
-        HDRFiles(0).Saved = True
         ' Errors from the refresh are ignored.
         On Error Resume Next
         Me.Refresh()

@@ -9,6 +9,7 @@ Partial Public Class Form1
     Inherits Form
 
     Private nFirstThumbnail As Integer = 1
+    Private tskThumbnails As Task ' the last LoadThumbnails run; ClearFiles waits for it
     Public MinPrecisionBits As Integer = 2
     Public MaxPrecisionBits As Integer = 16
     Public MinPrecisionValue As Integer = 2
@@ -330,7 +331,7 @@ Partial Public Class Form1
         SaveSetting("AutoHDR", "User", "LeftWaterMarkFontFamily", SharedFunctions.LeftWatermarkFont.Name)
         SaveSetting("AutoHDR", "User", "LeftWaterMarkFontSize", Str(SharedFunctions.LeftWatermarkFont.SizeInPoints))
         sOptions123 = ""
-        If (SharedFunctions.LeftWatermarkFont.Style And FontStyle.Regular) <> 0 Then
+        If SharedFunctions.LeftWatermarkFont.Style = FontStyle.Regular Then
             sOptions123 = sOptions123 & "R"
         End If
         If (SharedFunctions.LeftWatermarkFont.Style And FontStyle.Bold) <> 0 Then
@@ -354,7 +355,7 @@ Partial Public Class Form1
         SaveSetting("AutoHDR", "User", "RightWaterMarkFontFamily", SharedFunctions.RightWatermarkFont.Name)
         SaveSetting("AutoHDR", "User", "RightWaterMarkFontSize", Str(SharedFunctions.RightWatermarkFont.SizeInPoints))
         sOptions123 = ""
-        If (SharedFunctions.RightWatermarkFont.Style And FontStyle.Regular) <> 0 Then
+        If SharedFunctions.RightWatermarkFont.Style = FontStyle.Regular Then
             sOptions123 = sOptions123 & "R"
         End If
         If (SharedFunctions.RightWatermarkFont.Style And FontStyle.Bold) <> 0 Then
@@ -435,7 +436,7 @@ Partial Public Class Form1
             HDRFiles.Add(New HDRFile(dropData(i)))
         Next
         LoadItem(HDRFiles(0))
-        Dim tskThumbnails As New Task(AddressOf LoadThumbnails)
+        tskThumbnails = New Task(AddressOf LoadThumbnails)
         tskThumbnails.Start()
 
         ' Auto-preview runs only for a single dropped file; batches are left for explicit
@@ -475,7 +476,7 @@ Partial Public Class Form1
                 HDRFiles.Add(New HDRFile(OpenFileDialog1.FileNames(i)))
             Next
             LoadItem(HDRFiles(0))
-            Dim tskThumbnails As New Task(AddressOf LoadThumbnails)
+            tskThumbnails = New Task(AddressOf LoadThumbnails)
             tskThumbnails.Start()
 
             ' Unlike a drop, opening a single file always runs PreProcess. Only Process depends on

@@ -121,6 +121,7 @@ Partial Public Class Form1
         Else
             DownButton.Enabled = False
         End If
+        aPen.Dispose()
 
     End Sub
 
@@ -515,6 +516,8 @@ Partial Public Class Form1
         Dim bUnsavedFiles As Boolean = False
 
         ClearFiles = False
+        ' The list is not changed while the thumbnail task still walks it.
+        If tskThumbnails IsNot Nothing Then tskThumbnails.Wait()
 
         For Each aFile In HDRFiles
             If Not aFile.Processed Then bUnprocessedFiles = True
@@ -602,6 +605,8 @@ Partial Public Class Form1
         If bProcessing Then Exit Sub
 
         If My.Computer.Clipboard.ContainsImage Then
+            ' Cancelling the prompt about the open files leaves them and the shown image as they are.
+            If Not ClearFiles() Then Exit Sub
 
             Dim aTempImage As Bitmap
             Dim aGraphics As Graphics
@@ -631,19 +636,19 @@ Partial Public Class Form1
             aGraphics.CompositingQuality = CompositingQuality.HighQuality
             aGraphics.DrawImageUnscaled(aTempImage, 0, 0)
             aGraphics.Dispose()
+            aTempImage.Dispose() : imgAttributes.Dispose()
 
             OriginalBox.Image = aOriginalBitmap
             IntroBox.Visible = False
             ImageNumber.Text = "Image 1 of 1"
 
-            ClearFiles()
-
             BmpToRGB(aOriginalBitmap, FullImageData)
 
+            ' Unprocessed files the user kept stay ahead of the pasted image, the last item.
             HDRFiles.Add(New HDRFile("Untitled.bmp"))
-            HDRFiles.Item(0).BuildThumbnail(True)
+            HDRFiles.Item(HDRFiles.Count - 1).BuildThumbnail(True)
 
-            PreResize(HDRFiles.Item(0))
+            PreResize(HDRFiles.Item(HDRFiles.Count - 1))
 
             If AdvancedOptions.AutoPreview.Checked Then
                 PreProcess(True)
@@ -742,7 +747,7 @@ Partial Public Class Form1
 
     Private Sub UpButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles UpButton.Click
 
-        If nFirstThumbnail < HDRFiles.Count Then
+        If nFirstThumbnail > 1 Then
             nFirstThumbnail -= 1
             On Error Resume Next
             Refresh()

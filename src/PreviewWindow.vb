@@ -89,14 +89,16 @@ Public Class PreviewWindow
         gR.DrawImage(Form1.aOriginalBitmap, New Rectangle((Form1.nPreviewW - w) \ 2, (Form1.nPreviewH - h) \ 2, w, h), 0, 0, Form1.aOriginalBitmap.Width, Form1.aOriginalBitmap.Height, GraphicsUnit.Pixel, iAt)
 
         gR.Dispose()
+        iAt.Dispose()
         PreviewBox.Image = rBM
 
     End Sub
 
     Private Sub PreviewBox_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles PreviewBox.MouseMove
         If Not selecting Then Exit Sub
-        x = CType(e.X, UShort)
-        y = CType(e.Y, UShort)
+        ' A drag past the left or top edge gives negative positions; Paint clamps the frame anyway.
+        x = CType(Math.Max(e.X, 0), UShort)
+        y = CType(Math.Max(e.Y, 0), UShort)
         PreviewBox.Invalidate()
     End Sub
 
@@ -121,5 +123,6 @@ Public Class PreviewWindow
         e.Graphics.DrawLine(myPen, CType(x2, Int32), CType(y1, Int32), CType(x2, Int32), CType(y2, Int32))
         e.Graphics.DrawLine(myPen, CType(x2, Int32), CType(y2, Int32), CType(x1, Int32), CType(y2, Int32))
         e.Graphics.DrawLine(myPen, CType(x1, Int32), CType(y2, Int32), CType(x1, Int32), CType(y1, Int32))
+        myPen.Dispose()
     End Sub
 End Class

@@ -108,9 +108,8 @@ Module SharedFunctions
                 nHeight = aWMGraphics.MeasureString(sLeft & sRight, f).Height + 10
             Else
                 If Not aLeftBmp Is Nothing Then nHeight = aLeftBmp.Height
-                ' When both bitmaps are given, the right one sets the height, and a taller left
-                ' bitmap is clipped to the strip.
-                If Not aRightBmp Is Nothing Then nHeight = aRightBmp.Height
+                ' When both bitmaps are given, the taller one sets the height.
+                If Not aRightBmp Is Nothing Then nHeight = Math.Max(nHeight, aRightBmp.Height)
             End If
             ' This leaves a 10-pixel gap below the strip. For a 600-pixel-high image and a strip
             ' 30 high, nYOrigin is 560. When the image is too short, the strip is pinned at the
@@ -565,6 +564,7 @@ Module SharedFunctions
             aLayer2Graphics.Dispose()
             aLayer2.Dispose()
             aCopyOfSection.Dispose()
+            aImageAttributes.Dispose()
 
         Catch
 

@@ -177,9 +177,9 @@ Public Class Watermarks
     End Sub
 
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FontBtn.Click
-        ' The result is not checked, so on cancel FontDialog1.Font keeps its last value and is
-        ' still applied.
-        FontDialog1.ShowDialog()
+        ' The dialog starts from this side's font; cancelling it changes nothing.
+        FontDialog1.Font = If(bLeft, LeftWatermarkFont, RightWatermarkFont)
+        If FontDialog1.ShowDialog() <> DialogResult.OK Then Exit Sub
         If bLeft Then
             LeftWatermarkFont = FontDialog1.Font
         Else
@@ -216,14 +216,20 @@ Public Class Watermarks
             Exit Sub
         End If
         WatermarkBitmap.Text = OpenWatermarkFile.FileName
-        If bLeft Then
-            LeftWatermarkBitmap = WatermarkBitmap.Text
-            ' A file that is not an image makes Image.FromFile throw, and nothing here catches it.
-            LeftWatermarkBmp = Image.FromFile(LeftWatermarkBitmap)
-        Else
-            RightWatermarkBitmap = WatermarkBitmap.Text
-            RightWatermarkBmp = Image.FromFile(RightWatermarkBitmap)
-        End If
+        Try
+            ' The image is loaded before its path is kept, so a file that is not an image leaves
+            ' this side's bitmap and path as they were.
+            If bLeft Then
+                LeftWatermarkBmp = Image.FromFile(WatermarkBitmap.Text)
+                LeftWatermarkBitmap = WatermarkBitmap.Text
+            Else
+                RightWatermarkBmp = Image.FromFile(WatermarkBitmap.Text)
+                RightWatermarkBitmap = WatermarkBitmap.Text
+            End If
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.OkOnly, "Not an image")
+            WatermarkBitmap.Text = If(bLeft, LeftWatermarkBitmap, RightWatermarkBitmap)
+        End Try
 
     End Sub
     ''' <summary>

@@ -69,6 +69,13 @@ Public Class CoreTests
                          Assert.InRange(AutoHDR.Form1.aOriginalBitmap.GetPixel(x, 120).R - CInt(aSource.GetPixel(x, 120).R), -2, 2)
                      Next
                  End Using
+                 ' The same compensation stored as 2/3 rather than 67/100 shows the same.
+                 Dim b() As Byte = File.ReadAllBytes(sPhoto), sThird As String = Path.Combine(TempDir(), "third.jpg")
+                 Dim n As Integer = Enumerable.Range(0, b.Length - 8).First(Function(i) b.Skip(i).Take(8).SequenceEqual(New Byte() {67, 0, 0, 0, 100, 0, 0, 0}))
+                 b(n) = 2 : b(n + 4) = 3
+                 File.WriteAllBytes(sThird, b)
+                 f.LoadItem(New AutoHDR.Form1.HDRFile(sThird))
+                 Assert.Equal("+0.67", f.CompensationLbl.Text)
              End Sub)
     End Sub
 

@@ -3,13 +3,37 @@ Public Class FilesTests
         Return AutoHDR.My.MyProject.Forms.AdvancedOptions
     End Function
 
-    ''' <summary>A grey scene with a dark bar whose left edge is at x = 300 + nShift, and a square that is white at the brightest exposure.</summary>
-    Private Shared Function Scene(ByVal sDir As String, ByVal sName As String, ByVal nShift As Integer, ByVal nLevel As Integer) As String
+    ''' <summary>
+    ''' A grey scene with a dark bar whose left edge is at x = 300 + nShift, and a square that is
+    ''' white at the brightest exposure. Without bBar, the bar is a strip along the top edge,
+    ''' outside the area that is aligned.
+    ''' </summary>
+    Private Shared Function Scene(ByVal sDir As String, ByVal sName As String, ByVal nShift As Integer, ByVal nLevel As Integer, Optional ByVal bBar As Boolean = True) As String
         Dim sFile As String = Path.Combine(sDir, sName)
         Using aBitmap As New Bitmap(800, 600), g As Graphics = Graphics.FromImage(aBitmap)
             g.Clear(Color.FromArgb(nLevel, nLevel, nLevel))
+            If Not bBar Then
+                g.FillRectangle(Brushes.Black, 0, 0, 800, 20)
+                aBitmap.Save(sFile, Imaging.ImageFormat.Png)
+                Return sFile
+            End If
             g.FillRectangle(Brushes.Black, 300 + nShift, 100, 120, 280)
             g.FillRectangle(New SolidBrush(Color.FromArgb(nLevel + 75, nLevel + 75, nLevel + 75)), 150 + nShift, 200, 60, 60)
+            aBitmap.Save(sFile, Imaging.ImageFormat.Png)
+        End Using
+        Return sFile
+    End Function
+
+    ''' <summary>Black and white 8-px blocks, the same each time; in the top left quarter they lie nShift px further right.</summary>
+    Private Shared Function Blocks(ByVal sDir As String, ByVal sName As String, ByVal nShift As Integer) As String
+        Dim sFile As String = Path.Combine(sDir, sName), r As New Random(7)
+        Using aBitmap As New Bitmap(800, 600), g As Graphics = Graphics.FromImage(aBitmap)
+            g.Clear(Color.Black)
+            For y As Integer = 0 To 592 Step 8
+                For x As Integer = 0 To 792 Step 8
+                    If r.Next(2) = 1 Then g.FillRectangle(Brushes.White, x + If(x < 400 And y < 300, nShift, 0), y, 8, 8)
+                Next
+            Next
             aBitmap.Save(sFile, Imaging.ImageFormat.Png)
         End Using
         Return sFile
@@ -42,10 +66,17 @@ Public Class FilesTests
     Public Sub PasteLoadsTheClipboardImageAndCopyPutsTheResultThere()
         OnUI(Sub()
                  Dim f As AutoHDR.Form1 = MainForm()
-                 f.Show()
+                 Dim aFiles = CoreTests.Open(f, CoreTests.sPhoto)
                  AutoHDR.My.MyProject.Computer.Clipboard.SetImage(New Bitmap(CoreTests.sPhoto))
+                 ' Asked whether to keep the unprocessed photo: Cancel pastes nothing, Yes puts the
+                 ' pasted image, with its own thumbnail, after it, No leaves the pasted image alone.
+                 AnswerMessages(DialogResult.Cancel, DialogResult.Yes, DialogResult.No)
                  f.PasteToolStripMenuItem.PerformClick()
-                 Dim aFiles As List(Of AutoHDR.Form1.HDRFile) = Field(f, "HDRFiles")
+                 Assert.Equal(CoreTests.sPhoto, aFiles.Single().InputFile)
+                 f.PasteToolStripMenuItem.PerformClick()
+                 Assert.Equal("Untitled.bmp", aFiles(1).InputFile)
+                 Assert.NotNull(aFiles(1).ThumbnailBitmap)
+                 f.PasteToolStripMenuItem.PerformClick()
                  Assert.Equal("Untitled.bmp", aFiles.Single().InputFile)
                  Assert.Equal(320, CInt(f.nResizedW))
                  f.ProcessButton.PerformClick()
@@ -133,6 +164,18 @@ Public Class FilesTests
                  Assert.InRange(nSteps, 1, 2)
                  ' The square, the brightest part of every exposure, comes out white once the luminance is stretched.
                  Assert.InRange(CInt(aMerged.GetPixel(178, 228).G), 231, 255)
+                 ' Flat exposures match equally at every offset: they are not moved, so nothing is cropped.
+                 aFiles.Clear()
+                 CoreTests.Open(f, {60, 120, 180}.Select(Function(n) Scene(sDir, "flat" & n & ".png", 0, n, False)).ToArray())
+                 AnswerMessages(DialogResult.Yes)
+                 f.HDRIButton.PerformClick()
+                 Assert.Equal(New Size(800, 600), AutoHDR.Form1.aOriginalBitmap.Size)
+                 ' A quarter of one exposure lying 4 px off moves its quadrant by those 4 px, which the crop takes.
+                 aFiles.Clear()
+                 CoreTests.Open(f, Blocks(sDir, "b0.png", 4), Blocks(sDir, "b1.png", 0), Blocks(sDir, "b2.png", 0))
+                 AnswerMessages(DialogResult.Yes)
+                 f.HDRIButton.PerformClick()
+                 Assert.Equal(796, AutoHDR.Form1.aOriginalBitmap.Width)
              End Sub)
     End Sub
 
@@ -142,6 +185,8 @@ Public Class FilesTests
                  Dim f As AutoHDR.Form1 = MainForm()
                  CoreTests.Open(f, CoreTests.sPhoto)
                  f.ProcessButton.PerformClick()
+                 AnswerFileDialog(Nothing) ' a save whose dialog is cancelled saves nothing
+                 f.SaveButton.PerformClick()
                  Dim aAnswered = AnswerMessages(DialogResult.Cancel)
                  f.Close()
                  Assert.Equal({"Unsaved Images"}, aAnswered)

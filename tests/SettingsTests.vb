@@ -80,6 +80,20 @@ Public Class SettingsTests
                  SaveSetting("AutoHDR", "User", "RightWatermarkBitmap", sMark)
                  Dim f As AutoHDR.Form1 = MainForm()
                  CoreTests.Open(f, CoreTests.sPhoto)
+                 ' In the Watermarks dialog a cancelled font dialog keeps the font, and a file that is
+                 ' not an image gives a message and no bitmap.
+                 Using w As New AutoHDR.Watermarks
+                     Dim aFont As Font = AutoHDR.SharedFunctions.LeftWatermarkFont, sFake As String = Path.Combine(sDir, "fake.png")
+                     AnswerFileDialog(Nothing)
+                     CallPrivate(w.FontBtn, "OnClick", EventArgs.Empty)
+                     Assert.Same(aFont, AutoHDR.SharedFunctions.LeftWatermarkFont)
+                     File.WriteAllText(sFake, "not an image")
+                     AnswerFileDialog(sFake)
+                     Dim aMessages = AnswerMessages(DialogResult.OK)
+                     CallPrivate(w.SelectBmp, "OnClick", EventArgs.Empty)
+                     Assert.Equal({"Not an image"}, aMessages)
+                     Assert.Null(AutoHDR.SharedFunctions.LeftWatermarkBmp)
+                 End Using
                  Dim o As AutoHDR.AdvancedOptions = AutoHDR.My.MyProject.Forms.AdvancedOptions
                  ' The left text is typed into the Watermarks dialog that the settings open, and a click
                  ' on its second preview (plain text) picks it.

@@ -74,12 +74,15 @@ Module TestHost
         Return aCaptions
     End Function
 
-    ''' <summary>Types sFile into the next file dialog that comes up and presses its Open or Save button.</summary>
+    ''' <summary>
+    ''' Types sFile into the next file dialog that comes up and presses its Open or Save button;
+    ''' with Nothing, presses Cancel in the next file or font dialog.
+    ''' </summary>
     Sub AnswerFileDialog(ByVal sFile As String)
         WhenFormOpens("DialogForm", Function(aForm)
                                         Dim aControls = aForm.Controls.Cast(Of Control)()
-                                        aControls.OfType(Of ComboBox)().First(Function(c) c.DropDownStyle <> ComboBoxStyle.DropDownList).Text = sFile
-                                        aControls.OfType(Of Button)().First(Function(c) c.Text = "Open" Or c.Text = "Save").PerformClick()
+                                        If sFile IsNot Nothing Then aControls.OfType(Of ComboBox)().First(Function(c) c.DropDownStyle <> ComboBoxStyle.DropDownList).Text = sFile
+                                        aControls.OfType(Of Button)().First(Function(c) If(sFile Is Nothing, c.Text = "Cancel", c.Text = "Open" Or c.Text = "Save")).PerformClick()
                                         Return True
                                     End Function)
     End Sub

@@ -84,26 +84,29 @@ Public Class TiffTests
     End Sub
 
     <Fact>
-    Public Sub DngTilesWithRestartMarkersDecodeAsWithout()
+    Public Sub DngTilesWithRestartMarkersOrOneComponentDecodeAsPlainOnes()
         ' A DNG is "II" while the JPEG fields in its tiles, the DRI length among them, are big-endian
         OnUI(Sub()
                  Dim sDir As String = TempDir(), f As AutoHDR.Form1 = MainForm()
                  File.WriteAllBytes(Path.Combine(sDir, "plain.dng"), MakeDng())
                  File.WriteAllBytes(Path.Combine(sDir, "restart.dng"), MakeDng(2))
+                 File.WriteAllBytes(Path.Combine(sDir, "single.dng"), MakeDng(0, 1))
                  Load(f, Path.Combine(sDir, "plain.dng"))
                  Dim aPlain = f.InputData(0).pixRGB.Clone()
                  Load(f, Path.Combine(sDir, "restart.dng"))
+                 Assert.Equal(aPlain, f.InputData(0).pixRGB)
+                 Load(f, Path.Combine(sDir, "single.dng"))
                  Assert.Equal(aPlain, f.InputData(0).pixRGB)
              End Sub)
     End Sub
 
     ''' <summary>
     ''' A 16x16 DNG: RGGB CFA in four 8x8 tiles, lossless JPEG (predictor 1, two components a row
-    ''' of MCUs, as DNG writers store CFA data), 12 bits over a black level per CFA site. The left
-    ''' half is a red patch, the right half a grey ramp downwards; the camera space is linear sRGB
-    ''' seen through AsShotNeutral (0.5, 1, 0.8).
+    ''' of MCUs, as DNG writers store CFA data, or nComps 1), 12 bits over a black level per CFA
+    ''' site. The left half is a red patch, the right half a grey ramp downwards; the camera space
+    ''' is linear sRGB seen through AsShotNeutral (0.5, 1, 0.8).
     ''' </summary>
-    Public Shared Function MakeDng(Optional ByVal nRestartRows As Integer = 0) As Byte()
+    Public Shared Function MakeDng(Optional ByVal nRestartRows As Integer = 0, Optional ByVal nComps As Integer = 2) As Byte()
         Dim nBlack() As Integer = {256, 250, 260, 240}, nNeutral() As Double = {0.5, 1, 0.8}
         Dim nRaw(15, 15) As Integer ' (y, x)
         For y = 0 To 15
@@ -118,7 +121,7 @@ Public Class TiffTests
         Dim nTiles As New List(Of Object), nCounts As New List(Of Object)
         For t = 0 To 3
             nTiles.Add(CUInt(m.Position))
-            Dim aTile() As Byte = LosslessJpeg(nRaw, (t Mod 2) * 8, (t \ 2) * 8, nRestartRows)
+            Dim aTile() As Byte = LosslessJpeg(nRaw, (t Mod 2) * 8, (t \ 2) * 8, nRestartRows, nComps)
             w.Write(aTile)
             nCounts.Add(aTile.Length)
         Next
@@ -129,8 +132,8 @@ Public Class TiffTests
         Dim nToXyz() As Object = {0.4360747, 0.3850649, 0.1430804, 0.2225045, 0.7168786, 0.0606169, 0.0139322, 0.0971045, 0.7141733}
         Dim nFromXyz() As Object = {3.1338561, -1.6168667, -0.4906146, -0.9787684, 1.9161415, 0.033454, 0.0719453, -0.2289914, 1.4052427}
         Dim nLook As New List(Of Object)
-        For i = 1 To 8 ' 4 hues x 2 saturations x 1 value: no change
-            nLook.AddRange({0, 1, 1})
+        For i = 1 To 8 ' 4 hues x 2 saturations x 1 value: saturation doubled, which keeps grey grey
+            nLook.AddRange({0, 2, 1})
         Next
         Dim nIfd0 = Ifd(w, {254, 4, 1}, {330, 4, nRawIfd}, {34665, 4, nExif}, {50706, 1, 1, 4, 0, 0},
                         New Object() {50721, 10}.Concat(nFromXyz).ToArray(), New Object() {50722, 10}.Concat(nFromXyz).ToArray(),
@@ -180,14 +183,16 @@ Public Class TiffTests
     End Function
 
     ''' <summary>
-    ''' The 8x8 tile at (x0, y0) as a lossless JPEG of 4 columns x 8 rows, two components, 16-bit
-    ''' precision, predictor 1; one Huffman table with a 5-bit code k for each difference category k.
+    ''' The 8x8 tile at (x0, y0) as a lossless JPEG of 8 / nComps columns x 8 rows, nComps components,
+    ''' 16-bit precision, predictor 1; one Huffman table with a 5-bit code k for each difference
+    ''' category k.
     ''' </summary>
-    Private Shared Function LosslessJpeg(ByVal nRaw(,) As Integer, ByVal x0 As Integer, ByVal y0 As Integer, ByVal nRestartRows As Integer) As Byte()
+    Private Shared Function LosslessJpeg(ByVal nRaw(,) As Integer, ByVal x0 As Integer, ByVal y0 As Integer, ByVal nRestartRows As Integer, ByVal nComps As Integer) As Byte()
         Dim aOut As New List(Of Byte)
-        Dim aHead() As Integer = {&HFF, &HD8, &HFF, &HC3, 0, 14, 16, 0, 8, 0, 4, 2, 1, &H11, 0, 2, &H11, 0, &HFF, &HC4, 0, 36, 0, 0, 0, 0, 0, 17}
-        Dim aRestart() As Integer = If(nRestartRows > 0, {&HFF, &HDD, 0, 4, 0, nRestartRows * 4}, {})
-        aOut.AddRange(aHead.Concat(New Integer(10) {}).Concat(Enumerable.Range(0, 17)).Concat(aRestart).Concat({&HFF, &HDA, 0, 10, 2, 1, 0, 2, 0, 1, 0, 0}).Select(Function(b) CByte(b)))
+        Dim aHead = {&HFF, &HD8, &HFF, &HC3, 0, 8 + 3 * nComps, 16, 0, 8, 0, 8 \ nComps, nComps, 1, &H11, 0, 2, &H11, 0}.Take(12 + 3 * nComps).Concat({&HFF, &HC4, 0, 36, 0, 0, 0, 0, 0, 17})
+        Dim aRestart() As Integer = If(nRestartRows > 0, {&HFF, &HDD, 0, 4, 0, nRestartRows * 8 \ nComps}, {})
+        Dim aScan = {&HFF, &HDA, 0, 6 + 2 * nComps, nComps, 1, 0, 2, 0}.Take(5 + 2 * nComps).Concat({1, 0, 0})
+        aOut.AddRange(aHead.Concat(New Integer(10) {}).Concat(Enumerable.Range(0, 17)).Concat(aRestart).Concat(aScan).Select(Function(b) CByte(b)))
         Dim nAcc, nBits As Integer
         Dim Put = Sub(nValue As Integer, nLength As Integer)
                       For nBit = nLength - 1 To 0 Step -1
@@ -205,8 +210,8 @@ Public Class TiffTests
                 If nBits > 0 Then Put(&HFF, 8 - nBits)
                 aOut.AddRange({CByte(&HFF), CByte(&HD0 + ((y - y0) \ nRestartRows - 1) Mod 8)})
             End If
-            For x = x0 To x0 + 7 ' columns alternate between the two components
-                Dim nPredict As Integer = If(x - x0 >= 2, nRaw(y, x - 2), If(Not bFirstRow, nRaw(y - 1, x), 32768))
+            For x = x0 To x0 + 7 ' with two components, columns alternate between them
+                Dim nPredict As Integer = If(x - x0 >= nComps, nRaw(y, x - nComps), If(Not bFirstRow, nRaw(y - 1, x), 32768))
                 Dim nDiff As Integer = nRaw(y, x) - nPredict, nSize As Integer = 0
                 While Math.Abs(nDiff) >> nSize > 0
                     nSize += 1

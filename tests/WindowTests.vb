@@ -32,7 +32,7 @@ Public Class WindowTests
                  Raise(p.PreviewBox, "MouseDown", Mouse(10, 10))
                  Assert.Same(f.aOriginalPreviewBitmap, p.PreviewBox.Image)
                  p.MoveButton.PerformClick()
-                 Raise(p.PreviewBox, "MouseMove", Mouse(0, 0, MouseButtons.None))
+                 Raise(p.PreviewBox, "MouseMove", Mouse(-20, -20)) ' dragged past the top left: the frame stops at the edge
                  p.PreviewBox.Refresh()
                  Raise(p.PreviewBox, "MouseUp", Mouse(0, 0))
                  Using aSource As New Bitmap(CoreTests.sPhoto)
