@@ -814,6 +814,7 @@ ContinueProcessing:
     End Function
 
     Private Function PixelEdgeSmooth(ByRef nPos As Long, ByRef nPosFrom As Long, ByVal nSpread As Integer) As Single
+        Dim nIdx As Integer ' its own: Smooth calls this from several threads at once
         With InputData(CurrentData)
             If .pixHSL(nPos).L > .pixHSL(nPosFrom).L Then
                 nIdx = .pixHSL(nPos).L - .pixHSL(nPosFrom).L

@@ -227,7 +227,7 @@ Public Class Watermarks
                 RightWatermarkBitmap = WatermarkBitmap.Text
             End If
         Catch ex As Exception
-            MsgBox(ex.Message, MsgBoxStyle.OkOnly, "Not an image")
+            MsgBox(OpenWatermarkFile.FileName & " could not be read as an image.", MsgBoxStyle.OkOnly, "Not an image")
             WatermarkBitmap.Text = If(bLeft, LeftWatermarkBitmap, RightWatermarkBitmap)
         End Try
 

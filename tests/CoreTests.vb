@@ -110,6 +110,13 @@ Public Class CoreTests
                  Assert.NotEqual(nOriginal, nLow)
                  Assert.True(nHigh > nLow + 1, nLow & " " & nHigh)
                  Assert.Equal("Custom", f.PresetBox.Text)
+                 ' The same picture, opened again from a copy, comes out the same.
+                 Dim aHigh = f.OutputData(0).pixRGB.Clone(), sCopy As String = Path.Combine(TempDir(), "copy.jpg")
+                 File.Copy(sPhoto, sCopy)
+                 CType(Field(f, "HDRFiles"), List(Of AutoHDR.Form1.HDRFile)).Clear()
+                 Open(f, sCopy)
+                 f.ProcessButton.PerformClick()
+                 Assert.Equal(aHigh, f.OutputData(0).pixRGB)
              End Sub)
     End Sub
 

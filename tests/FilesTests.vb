@@ -172,7 +172,7 @@ Public Class FilesTests
                  Assert.Equal(New Size(800, 600), AutoHDR.Form1.aOriginalBitmap.Size)
                  ' A quarter of one exposure lying 4 px off moves its quadrant by those 4 px, which the crop takes.
                  aFiles.Clear()
-                 CoreTests.Open(f, Blocks(sDir, "b0.png", 4), Blocks(sDir, "b1.png", 0), Blocks(sDir, "b2.png", 0))
+                 CoreTests.Open(f, Blocks(sDir, "b0.png", -4), Blocks(sDir, "b1.png", 0), Blocks(sDir, "b2.png", 0))
                  AnswerMessages(DialogResult.Yes)
                  f.HDRIButton.PerformClick()
                  Assert.Equal(796, AutoHDR.Form1.aOriginalBitmap.Width)

@@ -80,20 +80,6 @@ Public Class SettingsTests
                  SaveSetting("AutoHDR", "User", "RightWatermarkBitmap", sMark)
                  Dim f As AutoHDR.Form1 = MainForm()
                  CoreTests.Open(f, CoreTests.sPhoto)
-                 ' In the Watermarks dialog a cancelled font dialog keeps the font, and a file that is
-                 ' not an image gives a message and no bitmap.
-                 Using w As New AutoHDR.Watermarks
-                     Dim aFont As Font = AutoHDR.SharedFunctions.LeftWatermarkFont, sFake As String = Path.Combine(sDir, "fake.png")
-                     AnswerFileDialog(Nothing)
-                     CallPrivate(w.FontBtn, "OnClick", EventArgs.Empty)
-                     Assert.Same(aFont, AutoHDR.SharedFunctions.LeftWatermarkFont)
-                     File.WriteAllText(sFake, "not an image")
-                     AnswerFileDialog(sFake)
-                     Dim aMessages = AnswerMessages(DialogResult.OK)
-                     CallPrivate(w.SelectBmp, "OnClick", EventArgs.Empty)
-                     Assert.Equal({"Not an image"}, aMessages)
-                     Assert.Null(AutoHDR.SharedFunctions.LeftWatermarkBmp)
-                 End Using
                  Dim o As AutoHDR.AdvancedOptions = AutoHDR.My.MyProject.Forms.AdvancedOptions
                  ' The left text is typed into the Watermarks dialog that the settings open, and a click
                  ' on its second preview (plain text) picks it.
@@ -115,6 +101,25 @@ Public Class SettingsTests
                      ' The text and its fade mark the bottom left, not the image above it.
                      Assert.True(Diff(aSaved, CoreTests.Result(), 16, nH - 30, 40, 15) > 10, "no left watermark")
                      Assert.True(Diff(aSaved, CoreTests.Result(), 16, nH - 90, 40, 15) < 3, "image changed")
+                 End Using
+                 ' In the Watermarks dialog a cancelled font dialog keeps the font, and a file that is
+                 ' not an image gives a message and no bitmap.
+                 Using w As New AutoHDR.Watermarks
+                     Dim aFont As Font = AutoHDR.SharedFunctions.LeftWatermarkFont, sFake As String = Path.Combine(sDir, "fake.png")
+                     AnswerFileDialog(Nothing)
+                     CallPrivate(w.FontBtn, "OnClick", EventArgs.Empty)
+                     Assert.Same(aFont, AutoHDR.SharedFunctions.LeftWatermarkFont)
+                     File.WriteAllText(sFake, "not an image")
+                     AnswerFileDialog(sFake)
+                     Dim aMessages = AnswerMessages(DialogResult.OK)
+                     CallPrivate(w.SelectBmp, "OnClick", EventArgs.Empty)
+                     Assert.Equal({"Not an image"}, aMessages)
+                     Assert.Null(AutoHDR.SharedFunctions.LeftWatermarkBmp)
+                     ' A bitmap picked while the text is on replaces the text and stays.
+                     w.WatermarkText.Text = "text"
+                     AnswerFileDialog(sMark)
+                     CallPrivate(w.SelectBmp, "OnClick", EventArgs.Empty)
+                     Assert.NotNull(AutoHDR.SharedFunctions.LeftWatermarkBmp)
                  End Using
              End Sub)
     End Sub

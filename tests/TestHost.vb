@@ -44,14 +44,14 @@ Module TestHost
     End Function
 
     ''' <summary>
-    ''' Hands each form of type sTypeName that comes up from now on to answer, until answer returns
-    ''' True.
+    ''' Hands each shown form of type sTypeName that comes up from now on to answer, until answer
+    ''' returns True.
     ''' </summary>
     Sub WhenFormOpens(ByVal sTypeName As String, ByVal answer As Func(Of Form, Boolean))
         Dim aTimer As New Windows.Forms.Timer With {.Interval = 50}
         AddHandler aTimer.Tick, Sub()
                                     For Each aForm As Form In Application.OpenForms
-                                        If aForm.GetType().Name = sTypeName Then
+                                        If aForm.GetType().Name = sTypeName AndAlso aForm.Visible Then ' a dialog's hidden form outlives it
                                             If answer(aForm) Then aTimer.Stop()
                                             Exit For
                                         End If
@@ -79,7 +79,11 @@ Module TestHost
     ''' with Nothing, presses Cancel in the next file or font dialog.
     ''' </summary>
     Sub AnswerFileDialog(ByVal sFile As String)
+        Dim nTicks As Integer = 0
         WhenFormOpens("DialogForm", Function(aForm)
+                                        ' Half a second to list its folder first: Mono's dialog pressed while it lists waits forever.
+                                        nTicks += 1
+                                        If nTicks < 10 Then Return False
                                         Dim aControls = aForm.Controls.Cast(Of Control)()
                                         If sFile IsNot Nothing Then aControls.OfType(Of ComboBox)().First(Function(c) c.DropDownStyle <> ComboBoxStyle.DropDownList).Text = sFile
                                         aControls.OfType(Of Button)().First(Function(c) If(sFile Is Nothing, c.Text = "Cancel", c.Text = "Open" Or c.Text = "Save")).PerformClick()
