@@ -522,7 +522,7 @@ Partial Public Class Form1
         Catch ex As Exception
             MsgBox(ex.ToString, , "An error occured during saving...")
             DisableButtons(False)
-            Exit Function
+            Return False
         End Try
     End Function
 
