@@ -151,12 +151,18 @@ Public Class FilesTests
         OnUI(Sub()
                  Dim sDir As String = TempDir()
                  Dim f As AutoHDR.Form1 = MainForm()
-                 Dim aFiles = CoreTests.Open(f, Scene(sDir, "dark.png", -3, 60), Scene(sDir, "mid.png", 0, 120), Scene(sDir, "light.png", 4, 180))
-                 Dim aAnswered = AnswerMessages(DialogResult.Yes)
-                 f.HDRIButton.PerformClick()
+                 Dim aFiles As List(Of AutoHDR.Form1.HDRFile) = Field(f, "HDRFiles")
+                 ' Opens the exposures in place of the listed files, merges them and gives the merged picture.
+                 Dim Merge = Function(sFiles As String()) As Bitmap
+                                 aFiles.Clear()
+                                 CoreTests.Open(f, sFiles)
+                                 AnswerMessages(DialogResult.Yes)
+                                 f.HDRIButton.PerformClick()
+                                 Return AutoHDR.Form1.aOriginalBitmap
+                             End Function
+                 Dim aMerged As Bitmap = Merge({Scene(sDir, "dark.png", -3, 60), Scene(sDir, "mid.png", 0, 120), Scene(sDir, "light.png", 4, 180)})
                  Assert.Equal("Untitled.bmp", aFiles.Single().InputFile)
                  ' The bar's left edge is one sharp step in the merged picture, not three.
-                 Dim aMerged As Bitmap = AutoHDR.Form1.aOriginalBitmap
                  Dim nSteps As Integer = 0
                  For x As Integer = 250 To 350
                      If Math.Abs(CInt(aMerged.GetPixel(x, 240).G) - aMerged.GetPixel(x + 1, 240).G) > 10 Then nSteps += 1
@@ -165,17 +171,9 @@ Public Class FilesTests
                  ' The square, the brightest part of every exposure, comes out white once the luminance is stretched.
                  Assert.InRange(CInt(aMerged.GetPixel(178, 228).G), 231, 255)
                  ' Flat exposures match equally at every offset: they are not moved, so nothing is cropped.
-                 aFiles.Clear()
-                 CoreTests.Open(f, {60, 120, 180}.Select(Function(n) Scene(sDir, "flat" & n & ".png", 0, n, False)).ToArray())
-                 AnswerMessages(DialogResult.Yes)
-                 f.HDRIButton.PerformClick()
-                 Assert.Equal(New Size(800, 600), AutoHDR.Form1.aOriginalBitmap.Size)
+                 Assert.Equal(New Size(800, 600), Merge({60, 120, 180}.Select(Function(n) Scene(sDir, "flat" & n & ".png", 0, n, False)).ToArray()).Size)
                  ' A quarter of one exposure lying 4 px off moves its quadrant by those 4 px, which the crop takes.
-                 aFiles.Clear()
-                 CoreTests.Open(f, Blocks(sDir, "b0.png", -4), Blocks(sDir, "b1.png", 0), Blocks(sDir, "b2.png", 0))
-                 AnswerMessages(DialogResult.Yes)
-                 f.HDRIButton.PerformClick()
-                 Assert.Equal(796, AutoHDR.Form1.aOriginalBitmap.Width)
+                 Assert.Equal(796, Merge({Blocks(sDir, "b0.png", -4), Blocks(sDir, "b1.png", 0), Blocks(sDir, "b2.png", 0)}).Width)
              End Sub)
     End Sub
 
