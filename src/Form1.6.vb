@@ -32,41 +32,41 @@ Partial Public Class Form1
 
     Dim nScale As Double
 
-    Private Sub Parallel3(ByVal y As Integer)
-        Dim w As Double, ai As Double, a As Single, [iS] As Double, iL As Single
-        Dim b As Single, x As Integer, z As Integer, ax As Integer, ay As Integer
-        Dim aq As Long, av As Long
-        Dim s As Integer = nUserSmoothing
+    Private Sub SmoothRow(ByVal y As Integer)
+        Dim nMinWeight As Double, nWeight As Double, nWeightSum As Single, nCentreWeight As Double, nLumSum As Single
+        Dim x As Integer, nDirection As Integer, nX As Integer, nY As Integer
+        Dim nPos As Long, nPosFrom As Long
 
-        aq = y * InputData(CurrentData).W
-        ' The centre weight is 5 - smoothing. With smoothing 2 the centre weighs 3 and w = 0.8/3,
-        ' so a neighbour counts only when PixelEdgeSmooth is below 0.2, and then adds at most 1/3.
-        [iS] = 5 - nUserSmoothing
-        w = (1 - nUserSmoothing * 0.1) / [iS]
+        nPos = y * InputData(CurrentData).W
+        ' The centre weight is 5 - smoothing. With smoothing 2 the centre weighs 3 and nMinWeight is
+        ' 0.8/3, so a neighbour counts only when PixelEdgeSmooth is below 0.2, and then adds at
+        ' most 1/3.
+        nCentreWeight = 5 - nUserSmoothing
+        nMinWeight = (1 - nUserSmoothing * 0.1) / nCentreWeight
         With InputData(CurrentData)
             For x = 0 To .W - 1
-                a = [iS]
-                iL = [iS] * .pixHSL(aq).L
-                ' Samples 16 directions at s radius steps each; neighbours across an edge fall
-                ' under w and are left out of the average.
-                For z = 0 To 15
-                    For iR As Integer = 1 To s
+                nWeightSum = nCentreWeight
+                nLumSum = nCentreWeight * .pixHSL(nPos).L
+                ' Samples 16 directions at nUserSmoothing radius steps each; neighbours across an
+                ' edge fall under nMinWeight and are left out of the average.
+                For nDirection = 0 To 15
+                    For iR As Integer = 1 To nUserSmoothing
                         ' RadiusSteps is indexed up to the smoothing setting, so it must stay
                         ' within ExpPoints.
-                        ax = capIntBounce(x + OffsetX(z) * RadiusSteps(iR), 0, InputData(CurrentData).W - 1)
-                        ay = capIntBounce(y + OffsetY(z) * RadiusSteps(iR), 0, InputData(CurrentData).H - 1)
-                        av = ay * InputData(CurrentData).W + ax
-                        ai = (1 - PixelEdgeSmooth(aq, av, 0)) / [iS]
-                        If ai > w Then
-                            iL = iL + .pixHSL(av).L * ai
-                            a = a + ai
+                        nX = capIntBounce(x + OffsetX(nDirection) * RadiusSteps(iR), 0, InputData(CurrentData).W - 1)
+                        nY = capIntBounce(y + OffsetY(nDirection) * RadiusSteps(iR), 0, InputData(CurrentData).H - 1)
+                        nPosFrom = nY * InputData(CurrentData).W + nX
+                        nWeight = (1 - PixelEdgeSmooth(nPos, nPosFrom, 0)) / nCentreWeight
+                        If nWeight > nMinWeight Then
+                            nLumSum = nLumSum + .pixHSL(nPosFrom).L * nWeight
+                            nWeightSum = nWeightSum + nWeight
                         End If
                     Next
                 Next
 
                 ' With smoothing 0 no neighbour is sampled and this copies L unchanged.
-                nOBSmooth(aq) = iL / a
-                aq = aq + 1
+                nOBSmooth(nPos) = nLumSum / nWeightSum
+                nPos = nPos + 1
             Next
         End With
     End Sub
@@ -78,115 +78,110 @@ Partial Public Class Form1
         End If
 
         ' Runs even when smoothing is 0, because every later step reads nOBSmooth.
-        Parallel.For(0, InputData(CurrentData).H, AddressOf Parallel3)
+        Parallel.For(0, InputData(CurrentData).H, AddressOf SmoothRow)
 
     End Sub
 
-    Private Sub Parallel1(ByVal y As Integer)
-        Dim i As UInt32, i2 As UInt32, i3 As UInt32, i4 As UInt32, iNew As UInt32
-        Dim aq As Long
+    Private Sub StretchRow(ByVal y As Integer)
+        Dim nValue As UInt32, nMax As UInt32, nMin As UInt32, nNew As UInt32
+        Dim nPos As Long
 
         With InputData(CurrentData)
-            aq = y * .W
+            nPos = y * .W
             For x As Integer = 0 To .W - 1
-                i = nOBSmooth(aq)
-                i3 = nMins(aq)
-                i2 = nMaxs(aq)
-                i4 = (i3 + i2) * 0.5
+                nValue = nOBSmooth(nPos)
+                nMin = nMins(nPos)
+                nMax = nMaxs(nPos)
                 ' Equal min and max would divide by zero, so the smoothed value passes through.
-                If i2 = i3 Then
-                    iNew = i
+                If nMax = nMin Then
+                    nNew = nValue
                 Else
                     ' Assumes nMins <= nOBSmooth <= nMaxs at each pixel, so the index stays in
                     ' 0..nArraySize; the operands are unsigned. With min 1000, max 3000 and value
                     ' 2000 the index is nArraySize/2. The result is the curve value on the full
                     ' 0..nArraySize scale, not put back into the min..max span.
-                    iNew = LookupContrast(nArraySize * CLng(i - i3) \ CLng(i2 - i3))
+                    nNew = LookupContrast(nArraySize * CLng(nValue - nMin) \ CLng(nMax - nMin))
                 End If
-                nOBHDR(aq) = iNew
-                aq = aq + 1
+                nOBHDR(nPos) = nNew
+                nPos = nPos + 1
             Next
         End With
     End Sub
 
-    Private Sub Parallel2(ByVal y As Integer)
-        Dim x As Integer, xv As Integer
-        Dim sv As UInt16
-        Dim [iS] As Single, iL As Single, iT As Single
-        Dim o1 As Double, o2 As Double
-        Dim aq As Long, arr2 As Long
+    Private Sub RenderRow(ByVal y As Integer)
+        Dim x As Integer, nStride As Integer
+        Dim nSmooth As UInt16
+        Dim nHue As Single, nLight As Single
+        Dim nBlend As Double, nSmoothDistance As Double, nDistance As Double
+        Dim nPos As Long, nByte As Long
         Dim r As Single, g As Single, b As Single
-        Dim oo As Single
+        Dim nSat As Single
 
         ' Bitmap rows are padded to a multiple of 4 bytes: a width of 101 gives 303 bytes, stored
         ' as 304.
-        xv = InputData(CurrentData).W * 3
-        While (xv Mod 4 <> 0)
-            xv = xv + 1
+        nStride = InputData(CurrentData).W * 3
+        While (nStride Mod 4 <> 0)
+            nStride = nStride + 1
         End While
-        arr2 = y * xv
+        nByte = y * nStride
         With InputData(CurrentData)
             For x = 0 To .W - 1
-                aq = y * .W + x
-                sv = nOBSmooth(aq)
-                o2 = .pixHSL(aq).S
-                o1 = .pixHSL(aq).H / 128
+                nPos = y * .W + x
+                nSmooth = nOBSmooth(nPos)
                 ' A saturation setting of 5 keeps the stored saturation (5 * 0.2 = 1), capped to
                 ' 0..1.
-                oo = cap(o2 * nInvArraySize * nUserSaturation * 0.2, 0, 1, False)
-                ' iL takes the hue here, before o1 is reused for the shadow blend and the distance
-                ' from mid-grey.
-                iL = o1
+                nSat = cap(.pixHSL(nPos).S * nInvArraySize * nUserSaturation * 0.2, 0, 1, False)
+                nHue = .pixHSL(nPos).H / 128
                 ' Compresses highlights in place: above 90% of nArraySize the excess is halved, so
                 ' nOBHDR holds the compressed value afterwards.
-                If nOBHDR(aq) > nArraySize * 0.9 Then nOBHDR(aq) = nArraySize * 0.9 + (nOBHDR(aq) - nArraySize * 0.9) * 0.5
+                If nOBHDR(nPos) > nArraySize * 0.9 Then nOBHDR(nPos) = nArraySize * 0.9 + (nOBHDR(nPos) - nArraySize * 0.9) * 0.5
                 'shadows
-                If nOBHDR(aq) > sv + 1000 Then
+                If nOBHDR(nPos) > nSmooth + 1000 Then
                     ' More than 1000 above the smoothed value uses only the shadow weight; at or
                     ' below it, only the highlight weight. A weight of 10 keeps the full
                     ' difference.
-                    iT = (sv + (nOBHDR(aq) - sv) * nUserShadow / 10) * nInvArraySize
+                    nLight = (nSmooth + (nOBHDR(nPos) - nSmooth) * nUserShadow / 10) * nInvArraySize
                 'highlights
-                ElseIf nOBHDR(aq) > sv Then
+                ElseIf nOBHDR(nPos) > nSmooth Then
                     ' Between 0 and 1000 the two weights blend: a difference of 250 gives a
                     ' quarter shadow weight and three quarters highlight weight.
-                    o1 = (nOBHDR(aq) - sv) / 1000
-                    iT = (sv + (nOBHDR(aq) - sv) * (o1 * nUserShadow + (1 - o1) * nUserHighlight) / 10) * nInvArraySize
+                    nBlend = (nOBHDR(nPos) - nSmooth) / 1000
+                    nLight = (nSmooth + (nOBHDR(nPos) - nSmooth) * (nBlend * nUserShadow + (1 - nBlend) * nUserHighlight) / 10) * nInvArraySize
                 Else
-                    iT = (sv - (sv - nOBHDR(aq)) * nUserHighlight / 10) * nInvArraySize
+                    nLight = (nSmooth - (nSmooth - nOBHDR(nPos)) * nUserHighlight / 10) * nInvArraySize
                 End If
-                o1 = Math.Abs(0.5 - sv * nInvArraySize)
-                o2 = Math.Abs(0.5 - nOBHDR(aq) * nInvArraySize)
+                nSmoothDistance = Math.Abs(0.5 - nSmooth * nInvArraySize)
+                nDistance = Math.Abs(0.5 - nOBHDR(nPos) * nInvArraySize)
                 ' Saturation falls when the final value sits nearer mid-grey than the smoothed
                 ' one, and rises when it moves away, in proportion to the change in distance.
-                oo = cap(oo - (oo * (o1 - o2)), 0, 1, False)
-                HSLtoRGB(r, g, b, iL, oo, iT)
+                nSat = cap(nSat - (nSat * (nSmoothDistance - nDistance)), 0, 1, False)
+                HSLtoRGB(r, g, b, nHue, nSat, nLight)
                 If r >= 0 AndAlso g >= 0 AndAlso b >= 0 Then
                     ' Bytes go in blue, green, red order at 8 bits for display, while pixRGB keeps
                     ' 16 bits.
-                    g_PixBytes(arr2 + 2) = r * 255
-                    g_PixBytes(arr2 + 1) = g * 255
-                    g_PixBytes(arr2) = b * 255
-                    OutputData(CurrentData).pixRGB(aq).R = r * 65535
-                    OutputData(CurrentData).pixRGB(aq).G = g * 65535
-                    OutputData(CurrentData).pixRGB(aq).B = b * 65535
-                    arr2 = arr2 + 3
+                    g_PixBytes(nByte + 2) = r * 255
+                    g_PixBytes(nByte + 1) = g * 255
+                    g_PixBytes(nByte) = b * 255
+                    OutputData(CurrentData).pixRGB(nPos).R = r * 65535
+                    OutputData(CurrentData).pixRGB(nPos).G = g * 65535
+                    OutputData(CurrentData).pixRGB(nPos).B = b * 65535
+                    nByte = nByte + 3
                 End If
             Next
         End With
         ' Zero the row padding after the last pixel.
-        While (arr2 Mod 4 <> 0)
-            g_PixBytes(arr2) = 0
-            arr2 = arr2 + 1
+        While (nByte Mod 4 <> 0)
+            g_PixBytes(nByte) = 0
+            nByte = nByte + 1
         End While
     End Sub
 
     Private Sub UpdateImage(ByRef Item As HDRFile)
-        Dim b As UInt16, t As UInt16, tCurrent As UInt16
-        Dim t1() As UInt16, t2() As UInt16
-        Dim so As Double
-        Dim lp As Long, lp2 As Long
-        Dim local_contrast As Double
+        Dim nNeighbour As UInt16, nLow As UInt16, nHigh As UInt16
+        Dim nLocalMin() As UInt16, nLocalMax() As UInt16
+        Dim nPlace As Double
+        Dim nPos As Long, nPosFrom As Long
+        Dim nExponent As Double
 
         ' Index 0 is the full image and needs a finished full pass; any other index is the
         ' preview.
@@ -203,59 +198,59 @@ Partial Public Class Form1
         End If
         ProgressLabel.Invalidate()
         With InputData(CurrentData)
-            Parallel.For(0, .H, AddressOf Parallel1)
+            Parallel.For(0, .H, AddressOf StretchRow)
             ' ReDim takes an upper bound, so each buffer has PixCount + 1 entries.
-            ReDim t1(.PixCount), t2(.PixCount)
-            Const _RadiusEdge As Integer = 1
-            local_contrast = 1 / (1 + nUserSharpen)
+            ReDim nLocalMin(.PixCount), nLocalMax(.PixCount)
+            Const nRadius As Integer = 1
+            nExponent = 1 / (1 + nUserSharpen)
             For x As Integer = 0 To .W - 1
                 For y As Integer = 0 To .H - 1
-                    lp = (y * .W) + x
-                    t = nOBHDR(lp)
-                    tCurrent = t
-                    For xx As Integer = (-_RadiusEdge) To _RadiusEdge
-                        For yy As Integer = (-_RadiusEdge) To _RadiusEdge
+                    nPos = (y * .W) + x
+                    nLow = nOBHDR(nPos)
+                    nHigh = nLow
+                    For xx As Integer = (-nRadius) To nRadius
+                        For yy As Integer = (-nRadius) To nRadius
                             If x + xx >= 0 AndAlso y + yy >= 0 AndAlso x + xx < .W AndAlso y + yy < .H Then
-                                lp2 = ((y + yy) * .W) + (x + xx)
-                                b = nOBHDR(lp2)
-                                If b < t Then t = b
-                                If b > tCurrent Then tCurrent = b
+                                nPosFrom = ((y + yy) * .W) + (x + xx)
+                                nNeighbour = nOBHDR(nPosFrom)
+                                If nNeighbour < nLow Then nLow = nNeighbour
+                                If nNeighbour > nHigh Then nHigh = nNeighbour
                             End If
                         Next
                     Next
-                    t1(lp) = t
-                    t2(lp) = tCurrent
+                    nLocalMin(nPos) = nLow
+                    nLocalMax(nPos) = nHigh
                 Next
             Next
-            ' Minimum and maximum were buffered in t1 and t2 first, so every pixel's 3x3 range
-            ' comes from the unmodified nOBHDR. Rewriting inside the scan above would let changed
-            ' pixels feed their neighbours.
-            For lp = 0 To .PixCount - 1
-                t = t1(lp)
-                tCurrent = t2(lp)
-                If tCurrent > t Then
-                    ' so places the pixel on -1..1 across its local range and raises it to
-                    ' 1/(1+sharpen). With sharpen 1, a pixel a quarter up the range gives so -0.5,
+            ' Minimum and maximum were buffered in nLocalMin and nLocalMax first, so every pixel's
+            ' 3x3 range comes from the unmodified nOBHDR. Rewriting inside the scan above would let
+            ' changed pixels feed their neighbours.
+            For nPos = 0 To .PixCount - 1
+                nLow = nLocalMin(nPos)
+                nHigh = nLocalMax(nPos)
+                If nHigh > nLow Then
+                    ' nPlace puts the pixel on -1..1 across its local range and raises it to
+                    ' 1/(1+sharpen). With sharpen 1, a pixel a quarter up the range gives -0.5,
                     ' then -0.707, and ends at 0.146 of the range, pushed away from the middle.
                     ' Sharpen 0 leaves it unchanged.
-                    so = (CDbl(CDbl(nOBHDR(lp) - t) / CDbl(tCurrent - t)) - 0.5) * 2
-                    If so < 0 Then
-                        so = 0.5 + (-((-so) ^ local_contrast)) / 2
+                    nPlace = ((nOBHDR(nPos) - nLow) / (nHigh - nLow) - 0.5) * 2
+                    If nPlace < 0 Then
+                        nPlace = 0.5 + (-((-nPlace) ^ nExponent)) / 2
                     Else
-                        so = 0.5 + (so ^ local_contrast) / 2
+                        nPlace = 0.5 + (nPlace ^ nExponent) / 2
                     End If
-                    nOBHDR(lp) = t + (so * CDbl(tCurrent - t))
+                    nOBHDR(nPos) = nLow + (nPlace * (nHigh - nLow))
                 Else
                     ' A flat 3x3 neighbourhood takes the smoothed value, not the contrast-curve
-                    ' value from Parallel1.
-                    nOBHDR(lp) = nOBSmooth(lp)
+                    ' value from StretchRow.
+                    nOBHDR(nPos) = nOBSmooth(nPos)
                 End If
 
             Next
 
-            Erase t1, t2
+            Erase nLocalMin, nLocalMax
 
-            ' The bitmap is locked and the RGB output sized before Parallel2 writes g_PixBytes and
+            ' The bitmap is locked and the RGB output sized before RenderRow writes g_PixBytes and
             ' pixRGB.
             If CurrentData = 0 Then
                 LockBitmap(aNewBitmap)
@@ -264,7 +259,7 @@ Partial Public Class Form1
             End If
             OutputData(CurrentData).ResizeRGB()
 
-            Parallel.For(0, .H, AddressOf Parallel2)
+            Parallel.For(0, .H, AddressOf RenderRow)
             If CurrentData = 0 Then
                 UnlockBitmap(aNewBitmap)
             Else
