@@ -9,7 +9,6 @@ Imports System.Drawing.Imaging
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
-    Public Const RST0 As Integer = &HD0
     Public DNGRow As Integer
     Public DNGsubrow As Integer
     Public DNGCol As Integer
@@ -30,9 +29,9 @@ Partial Public Class Form1
     Private nTileOffsets() As ULong
 
     Sub SetDefaultIFDEntries()
-        nPhotometricInterpretation = CUShort(0)
+        nPhotometricInterpretation = 0
         DNGWhite = 65535
-        nCompression = CUShort(1)
+        nCompression = 1
     End Sub
 
     ' Byte readers on nFileBytes and writers on BinaryData at nPointer. bTiffOrder True follows
@@ -251,14 +250,13 @@ Partial Public Class Form1
     End Sub
 
     Sub LoadTiffInformation(ByRef Item As HDRFile)
-        Dim Temp1 As ULong, H As Double, S As Double, L As Double
+        Dim nPos As ULong, H As Double, S As Double, L As Double
         Dim sInput As String = Item.InputFile
         nFileBytes = Microsoft.VisualBasic.FileIO.FileSystem.ReadAllBytes(sInput)
         nPointer = 0
         sByteOrder = GetString(2)
         GetUShort(True)
-        Temp1 = GetULong(True)
-        nPointer = Temp1
+        nPointer = GetULong(True)
 
         nNewSubFileType = -1
         IFDs = New Collection
@@ -317,13 +315,12 @@ Partial Public Class Form1
                 nPointer = CLng(nTileOffsets(i))
                 Dim di As New DecompressInfo
                 If Not GetSoi(di) Then GoTo DecodeFailed
-                Dim marker As Integer = CInt(ProcessTables(di))
-                Select Case marker
-                    Case 256
+                Select Case ProcessTables(di)
+                    Case JpegMarker.M_ERROR
                         GoTo DecodeFailed
-                    Case &HC0, &HC1, &HC3
+                    Case JpegMarker.M_SOF0, JpegMarker.M_SOF1, JpegMarker.M_SOF3
                         GetSof(di)
-                    Case &HC2
+                    Case JpegMarker.M_SOF2
                         GoTo DecodeFailed
                     Case Else
                         GoTo DecodeFailed
@@ -341,22 +338,22 @@ Partial Public Class Form1
             Next
 
             If bIsDNG Then
-                Dim Temp As Double
+                Dim nValue As Double
                 For j = 0 To FullImageData.W - 1
                     For k = 0 To FullImageData.H - 1
-                        Temp1 = CULng((k * FullImageData.W) + j)
+                        nPos = CULng((k * FullImageData.W) + j)
                         With FullImageData
-                            Temp = cap(CSng((.pixRGB(Temp1).R - Tiff.nBlackLevel(j Mod 2, k Mod 2)) / DNGWhite * &HFFFFL), 0, &HFFFF, False)
-                            .pixRGB(Temp1).R = 0
-                            .pixRGB(Temp1).G = 0
-                            .pixRGB(Temp1).B = 0
+                            nValue = cap(CSng((.pixRGB(nPos).R - Tiff.nBlackLevel(j Mod 2, k Mod 2)) / DNGWhite * &HFFFFL), 0, &HFFFF, False)
+                            .pixRGB(nPos).R = 0
+                            .pixRGB(nPos).G = 0
+                            .pixRGB(nPos).B = 0
                             Select Case nCFA(j Mod 2, k Mod 2)
                                 Case 0
-                                    .pixRGB(Temp1).R = CUShort(Temp)
+                                    .pixRGB(nPos).R = CUShort(nValue)
                                 Case 1
-                                    .pixRGB(Temp1).G = CUShort(Temp)
+                                    .pixRGB(nPos).G = CUShort(nValue)
                                 Case 2
-                                    .pixRGB(Temp1).B = CUShort(Temp)
+                                    .pixRGB(nPos).B = CUShort(nValue)
                             End Select
                         End With
                     Next
@@ -420,7 +417,7 @@ Partial Public Class Form1
                     AnalogueBalanceMatrix(i, i) = Tiff.nAnalogueBalance(i)
                 Next
 
-                Dim Identity(3, 3) As Double : Dim Product(3, 3) As Double
+                Dim XYZtoCamera(3, 3) As Double : Dim Product(3, 3) As Double
                 For i = 0 To 2
                     For j = 0 To 2
                         For k = 0 To 2
@@ -432,7 +429,7 @@ Partial Public Class Form1
                 For i = 0 To 2
                     For j = 0 To 2
                         For k = 0 To 2
-                            Identity(i, j) = Identity(i, j) + Product(i, k) * ColorMatrix(k, j)
+                            XYZtoCamera(i, j) = XYZtoCamera(i, j) + Product(i, k) * ColorMatrix(k, j)
                         Next
                     Next
                 Next
@@ -440,7 +437,7 @@ Partial Public Class Form1
                 Dim AsShotNeutral2(3) As Double
                 For i = 0 To 2
                     For j = 0 To 2
-                        AsShotNeutral2(i) = AsShotNeutral2(i) + Identity(i, j) * Tiff.nAsShotNeutral(j)
+                        AsShotNeutral2(i) = AsShotNeutral2(i) + XYZtoCamera(i, j) * Tiff.nAsShotNeutral(j)
                     Next
                 Next
 
@@ -463,29 +460,27 @@ Partial Public Class Form1
                 Dim inv(3, 3) As Double
                 pseudoinverse(CameraNeutralMatrix, inv, 3)
 
-                ' Calculate XYZD50 to RGB matrix
-                Dim Identity3(3, 3) As Double
+                ' Calculate the camera to XYZ D50 matrix
+                Dim ForwardNeutral(3, 3) As Double
                 For i = 0 To 2
                     For j = 0 To 2
                         For k = 0 To 2
-                            Identity3(i, j) = Identity3(i, j) + ForwardMatrix(i, k) * inv(k, j)
+                            ForwardNeutral(i, j) = ForwardNeutral(i, j) + ForwardMatrix(i, k) * inv(k, j)
                         Next
                     Next
                 Next
 
-                Dim XYZtoProPhotoRGB(3, 3) As Double
+                Dim CameraToXYZ(3, 3) As Double
                 For i = 0 To 2
                     For j = 0 To 2
                         For k = 0 To 2
-                            XYZtoProPhotoRGB(i, j) = XYZtoProPhotoRGB(i, j) + Identity3(i, k) * ProductInverse(k, j)
+                            CameraToXYZ(i, j) = CameraToXYZ(i, j) + ForwardNeutral(i, k) * ProductInverse(k, j)
                         Next
                     Next
                 Next
-
-                Dim Product1(4, 3) As Double
 
                 Dim mInverse(3, 3) As Double
-                pseudoinverse(Identity, mInverse, 3)
+                pseudoinverse(XYZtoCamera, mInverse, 3)
 
                 ' Demosaic using bilinear interpolation
                 Dim PixelCount As Double
@@ -515,8 +510,8 @@ Partial Public Class Form1
                             FullImageData.pixRGB((k * FullImageData.W) + j).R = CUShort(Ravg / PixelCount)
                         End If
                         PixelCount = 0
-                        Dim ByAvg As Double
-                        ByAvg = 0
+                        Dim Gavg As Double
+                        Gavg = 0
                         If nCFA(j Mod 2, k Mod 2) <> 1 Then
                             ' Green channel
                             For m = -1 To 1
@@ -526,7 +521,7 @@ Partial Public Class Form1
                                             If k + n >= 0 Then
                                                 If j + m < FullImageData.W Then
                                                     If k + n < FullImageData.H Then
-                                                        ByAvg = ByAvg + FullImageData.pixRGB(((k + n) * FullImageData.W) + (j + m)).G
+                                                        Gavg = Gavg + FullImageData.pixRGB(((k + n) * FullImageData.W) + (j + m)).G
                                                         PixelCount = PixelCount + 1
                                                     End If
                                                 End If
@@ -535,7 +530,7 @@ Partial Public Class Form1
                                     End If
                                 Next
                             Next
-                            FullImageData.pixRGB((k * FullImageData.W) + j).G = CUShort(ByAvg / PixelCount)
+                            FullImageData.pixRGB((k * FullImageData.W) + j).G = CUShort(Gavg / PixelCount)
                         End If
                         PixelCount = 0
                         Dim Bavg As Double
@@ -563,13 +558,11 @@ Partial Public Class Form1
                     Next
                 Next
 
-                Dim LookTable(2, 2, 2, 3) As Double
                 Dim HueIndex(2) As Integer
                 Dim SatIndex(2) As Integer
                 Dim ValIndex(2) As Integer
 
-                Dim Input1(3) As Double : Dim Input2(3) As Double : Dim Input3(3) As Double : Dim Output(3) As Double : Dim Output2(3) As Double
-                Dim delta As Double = 0
+                Dim CameraRGB(3) As Double : Dim XYZD50(3) As Double : Dim ProPhotoRGB(3) As Double : Dim sRGB(3) As Double
                 Dim index As ULong
                 Dim LookIndex As Integer
 
@@ -581,19 +574,19 @@ Partial Public Class Form1
 
                 For index = 0 To CULng(FullImageData.PixCount - 1)
                     With FullImageData
-                        Input1(0) = .pixRGB(index).R / 256
-                        Input1(1) = .pixRGB(index).G / 256
-                        Input1(2) = .pixRGB(index).B / 256
+                        CameraRGB(0) = .pixRGB(index).R / 256
+                        CameraRGB(1) = .pixRGB(index).G / 256
+                        CameraRGB(2) = .pixRGB(index).B / 256
                     End With
-                    Input2(0) = Input1(0) * XYZtoProPhotoRGB(0, 0) + Input1(1) * XYZtoProPhotoRGB(0, 1) + Input1(2) * XYZtoProPhotoRGB(0, 2)
-                    Input2(1) = Input1(0) * XYZtoProPhotoRGB(1, 0) + Input1(1) * XYZtoProPhotoRGB(1, 1) + Input1(2) * XYZtoProPhotoRGB(1, 2)
-                    Input2(2) = Input1(0) * XYZtoProPhotoRGB(2, 0) + Input1(1) * XYZtoProPhotoRGB(2, 1) + Input1(2) * XYZtoProPhotoRGB(2, 2)
-                    Output(0) = Input2(0) * 1.3459433009 + Input2(1) * -0.2556075093 + Input2(2) * -0.0511117659
-                    Output(1) = Input2(0) * -0.5445988695 + Input2(1) * 1.5081673177 + Input2(2) * 0.0205351416
-                    Output(2) = Input2(0) * 0 + Input2(1) * 0 + Input2(2) * 1.2118127507
+                    XYZD50(0) = CameraRGB(0) * CameraToXYZ(0, 0) + CameraRGB(1) * CameraToXYZ(0, 1) + CameraRGB(2) * CameraToXYZ(0, 2)
+                    XYZD50(1) = CameraRGB(0) * CameraToXYZ(1, 0) + CameraRGB(1) * CameraToXYZ(1, 1) + CameraRGB(2) * CameraToXYZ(1, 2)
+                    XYZD50(2) = CameraRGB(0) * CameraToXYZ(2, 0) + CameraRGB(1) * CameraToXYZ(2, 1) + CameraRGB(2) * CameraToXYZ(2, 2)
+                    ProPhotoRGB(0) = XYZD50(0) * 1.3459433009 + XYZD50(1) * -0.2556075093 + XYZD50(2) * -0.0511117659
+                    ProPhotoRGB(1) = XYZD50(0) * -0.5445988695 + XYZD50(1) * 1.5081673177 + XYZD50(2) * 0.0205351416
+                    ProPhotoRGB(2) = XYZD50(0) * 0 + XYZD50(1) * 0 + XYZD50(2) * 1.2118127507
 
                     ' Convert ProPhoto RGB to HSL
-                    RGBtoHSL(cap(CSng(Output(0) / 255), 0, 1, False), cap(CSng(Output(1) / 255), 0, 1, False), cap(CSng(Output(2) / 255), 0, 1, False), H, S, L)
+                    RGBtoHSL(cap(CSng(ProPhotoRGB(0) / 255), 0, 1, False), cap(CSng(ProPhotoRGB(1) / 255), 0, 1, False), cap(CSng(ProPhotoRGB(2) / 255), 0, 1, False), H, S, L)
 
                     HueIndex(0) = CInt(Floor(H / 360 * Tiff.nHueDims) Mod Tiff.nHueDims)
                     HueIndex(1) = CInt((HueIndex(0) + 1) Mod Tiff.nHueDims)
@@ -602,13 +595,13 @@ Partial Public Class Form1
                     ValIndex(0) = CInt(cap(CSng(L * Tiff.nValDims), 0, Tiff.nValDims - 1, False))
                     ValIndex(1) = CInt(cap(CSng(ValIndex(0) + 1), 0, Tiff.nValDims - 1, False))
 
-                    Dim LookTablePCs(2, 2, 2, 3) As Double
+                    Dim LookCorners(2, 2, 2, 3) As Double
                     For i = 0 To 1
                         For j = 0 To 1
                             For k = 0 To 1
                                 For c = 0 To 2
                                     LookIndex = CInt((ValIndex(k) * Tiff.nSatDims * Tiff.nHueDims + HueIndex(i) * Tiff.nSatDims + SatIndex(j)) * 3 + c)
-                                    LookTablePCs(i, j, k, c) = Tiff.nProfileLookTableData(LookIndex)
+                                    LookCorners(i, j, k, c) = Tiff.nProfileLookTableData(LookIndex)
                                 Next
                             Next
                         Next
@@ -621,7 +614,7 @@ Partial Public Class Form1
                     Dim hueShift As Double = 0
                     For j = 0 To 1
                         For k = 0 To 1
-                            Dim diff As Double = LookTablePCs(0, j, k, 0) + (LookTablePCs(1, j, k, 0) - LookTablePCs(0, j, k, 0)) * hueDelta
+                            Dim diff As Double = LookCorners(0, j, k, 0) + (LookCorners(1, j, k, 0) - LookCorners(0, j, k, 0)) * hueDelta
                             hueShift += diff / 4
                         Next
                     Next
@@ -629,7 +622,7 @@ Partial Public Class Form1
                     Dim satScale As Double = 0
                     For i = 0 To 1
                         For k = 0 To 1
-                            Dim diff As Double = LookTablePCs(i, 0, k, 1) + (LookTablePCs(i, 1, k, 1) - LookTablePCs(i, 0, k, 1)) * satDelta
+                            Dim diff As Double = LookCorners(i, 0, k, 1) + (LookCorners(i, 1, k, 1) - LookCorners(i, 0, k, 1)) * satDelta
                             satScale += diff / 4
                         Next
                     Next
@@ -637,7 +630,7 @@ Partial Public Class Form1
                     Dim valScale As Double = 0
                     For i = 0 To 1
                         For j = 0 To 1
-                            Dim diff As Double = LookTablePCs(i, j, 0, 2) + (LookTablePCs(i, j, 1, 2) - LookTablePCs(i, j, 0, 2)) * valDelta
+                            Dim diff As Double = LookCorners(i, j, 0, 2) + (LookCorners(i, j, 1, 2) - LookCorners(i, j, 0, 2)) * valDelta
                             valScale += diff / 4
                         Next
                     Next
@@ -649,60 +642,60 @@ Partial Public Class Form1
                     L = cap(CSng(L * valScale), 0, 1, False)
 
                     ' Convert ProPhoto RGB HSL to RGB
-                    HSLtoRGB(Output(0), Output(1), Output(2), H, S, L)
+                    HSLtoRGB(ProPhotoRGB(0), ProPhotoRGB(1), ProPhotoRGB(2), H, S, L)
 
-                    Output(0) = Output(0) * 255 : Output(1) = Output(1) * 255 : Output(2) = Output(2) * 255
+                    ProPhotoRGB(0) = ProPhotoRGB(0) * 255 : ProPhotoRGB(1) = ProPhotoRGB(1) * 255 : ProPhotoRGB(2) = ProPhotoRGB(2) * 255
 
-                    Input2(0) = Output(0) * 0.797675 + Output(1) * 0.135192 + Output(2) * 0.0313534
-                    Input2(1) = Output(0) * 0.28804 + Output(1) * 0.711874 + Output(2) * 0.00086
-                    Input2(2) = Output(0) * 0 + Output(1) * 0 + Output(2) * 0.82521
+                    XYZD50(0) = ProPhotoRGB(0) * 0.797675 + ProPhotoRGB(1) * 0.135192 + ProPhotoRGB(2) * 0.0313534
+                    XYZD50(1) = ProPhotoRGB(0) * 0.28804 + ProPhotoRGB(1) * 0.711874 + ProPhotoRGB(2) * 0.00086
+                    XYZD50(2) = ProPhotoRGB(0) * 0 + ProPhotoRGB(1) * 0 + ProPhotoRGB(2) * 0.82521
 
-                    Output2(0) = Input2(0) * 3.1338561 + Input2(1) * -1.6168667 + Input2(2) * -0.4906146
-                    Output2(1) = Input2(0) * -0.9787684 + Input2(1) * 1.91614154 + Input2(2) * 0.033454
-                    Output2(2) = Input2(0) * 0.0719453 + Input2(1) * -0.2289914 + Input2(2) * 1.4052427
+                    sRGB(0) = XYZD50(0) * 3.1338561 + XYZD50(1) * -1.6168667 + XYZD50(2) * -0.4906146
+                    sRGB(1) = XYZD50(0) * -0.9787684 + XYZD50(1) * 1.91614154 + XYZD50(2) * 0.033454
+                    sRGB(2) = XYZD50(0) * 0.0719453 + XYZD50(1) * -0.2289914 + XYZD50(2) * 1.4052427
 
                     ' Convert output from range 0-255 to 0-1
-                    Output2(0) = Output2(0) / 255 : Output2(1) = Output2(1) / 255 : Output2(2) = Output2(2) / 255
+                    sRGB(0) = sRGB(0) / 255 : sRGB(1) = sRGB(1) / 255 : sRGB(2) = sRGB(2) / 255
 
                     ' Apply sRGB gamma correction
                     For i = 0 To 2
-                        If Output2(i) <= 0.0031308 Then
-                            Output2(i) = Output2(i) * 12.92
+                        If sRGB(i) <= 0.0031308 Then
+                            sRGB(i) = sRGB(i) * 12.92
                         Else
-                            Output2(i) = 1.055 * (Output2(i) ^ (1 / 2.4)) - 0.055
+                            sRGB(i) = 1.055 * (sRGB(i) ^ (1 / 2.4)) - 0.055
                         End If
                     Next
 
                     ' Convert sRGB RGB To HSV
-                    RGBtoHSV(Output2(0), Output2(1), Output2(2), H, S, L)
+                    RGBtoHSV(sRGB(0), sRGB(1), sRGB(2), H, S, L)
                     L = L ^ 0.9090909090909091
 
                     ' Apply adaptive tone-mapping
-                    Dim LL As Double
-                    LL = L
+                    Dim NewL As Double
+                    NewL = L
                     If L > 0.5 Then
-                        LL = 0.5 + (((L - 0.5) * 2) ^ (7 / 8)) * 0.5
+                        NewL = 0.5 + (((L - 0.5) * 2) ^ (7 / 8)) * 0.5
                     ElseIf L < 0.5 Then
-                        LL = 0.5 - (((0.5 - L) * 2) ^ (7 / 8)) * 0.5
+                        NewL = 0.5 - (((0.5 - L) * 2) ^ (7 / 8)) * 0.5
                     End If
 
-                    Dim LdMLdimMLL As Double
-                    LdMLdimMLL = Abs(0.5 - L)
-                    Dim LdMLdimMLLL As Double
-                    LdMLdimMLLL = Abs(0.5 - LL)
+                    Dim Distance As Double
+                    Distance = Abs(0.5 - L)
+                    Dim NewDistance As Double
+                    NewDistance = Abs(0.5 - NewL)
 
-                    Dim S1 As Double = cap(CSng(S - S * (LdMLdimMLL - LdMLdimMLLL)), 0, 1, False)
-                    S1 = 1 - ((1 - S1) ^ (9 / 8))
+                    Dim NewS As Double = cap(CSng(S - S * (Distance - NewDistance)), 0, 1, False)
+                    NewS = 1 - ((1 - NewS) ^ (9 / 8))
 
                     ' Convert sRGB HSV To RGB
-                    HSVtoRGB(Output2(0), Output2(1), Output2(2), H, S1, LL)
+                    HSVtoRGB(sRGB(0), sRGB(1), sRGB(2), H, NewS, NewL)
 
-                    Output2(0) = Output2(0) * nArraySize : Output2(1) = Output2(1) * nArraySize : Output2(2) = Output2(2) * nArraySize
+                    sRGB(0) = sRGB(0) * nArraySize : sRGB(1) = sRGB(1) * nArraySize : sRGB(2) = sRGB(2) * nArraySize
 
                     With FullImageData.pixRGB(index)
-                        .R = CUShort(cap(Output2(0), 0, nArraySize, False))
-                        .G = CUShort(cap(Output2(1), 0, nArraySize, False))
-                        .B = CUShort(cap(Output2(2), 0, nArraySize, False))
+                        .R = CUShort(cap(sRGB(0), 0, nArraySize, False))
+                        .G = CUShort(cap(sRGB(1), 0, nArraySize, False))
+                        .B = CUShort(cap(sRGB(2), 0, nArraySize, False))
                     End With
                 Next
 
@@ -756,7 +749,7 @@ DecodeFailed:
                 data = GetUByte()
             Loop
         Loop
-        If data <> RST0 + dcPtr.nextRestartNum Then Return -1 ' Something's messed up: need a warm boot
+        If data <> JpegMarker.M_RST0 + dcPtr.nextRestartNum Then Return -1 ' Something's messed up: need a warm boot
         ' OK, set up for the new interval
         dcPtr.restartRowsToGo = dcPtr.restartInRows
         dcPtr.nextRestartNum = (dcPtr.nextRestartNum + 1) And 7
