@@ -34,9 +34,8 @@ Partial Public Class Form1
             LoadOneExposure(aHDRFile)
         Next aHDRFile
 
-        Dim c, e As Integer
+        Dim e As Integer
         Dim xi, yi As Integer
-        c = (HDRFiles.Count + 1) \ 2
         For e = 0 To HDRFiles.Count - 1
             ' The reference exposure is never aligned, so these zeros are the shifts it keeps;
             ' resetting also clears shifts from an earlier run.
@@ -55,51 +54,45 @@ Partial Public Class Form1
         ' 101 gives 303, padded to 304.
         nBytes = (3 * nResizedW) : While (nBytes Mod 4 <> 0) : nBytes += 1 : End While
 
-        Dim mass(2, nResizedW, nResizedH) As Double
-        Dim colProfile(2, nResizedW) As Double
-        Dim rowProfile(2, nResizedH) As Double
-        Dim MaxDiffMap As Integer = 2000
-        Dim HorizontalMask(2, MaxDiffMap, 4) As Integer
-        Dim DiffMapCount(2) As Integer
+        Dim thresholdMap(2, nResizedW, nResizedH) As Double
 
         Dim centerImage As Integer
-        Dim grayHeightRef, grayWidthRef As Integer
+        Dim grayX, grayY As Integer
         Dim refPos As Long
 
         ' Reference exposure: 5 files give index 2, and 4 files also give index 2.
         centerImage = HDRFiles.Count \ 2
 
         LockBitmap(HDRFiles(centerImage).ResizedBitmap)
-        For grayHeightRef = 0 To nResizedH - 1
-            refPos = grayHeightRef * nBytes
-            For grayWidthRef = 0 To nResizedW - 1
+        For grayY = 0 To nResizedH - 1
+            refPos = grayY * nBytes
+            For grayX = 0 To nResizedW - 1
                 ' Bytes are stored B, G, R. The weights 54, 183 and 19 sum to 256, so white (255,
                 ' 255, 255) gives 255 * 256 / 65536, about 0.996.
-                mass(0, grayWidthRef, grayHeightRef) = ((g_PixBytes(refPos + 2) * 54) + (g_PixBytes(refPos + 1) * 183) + (g_PixBytes(refPos) * 19)) / 256 / 256
+                thresholdMap(0, grayX, grayY) = ((g_PixBytes(refPos + 2) * 54) + (g_PixBytes(refPos + 1) * 183) + (g_PixBytes(refPos) * 19)) / 256 / 256
                 refPos += 3
-            Next grayWidthRef
-        Next grayHeightRef
+            Next grayX
+        Next grayY
         UnlockBitmap(HDRFiles(centerImage).ResizedBitmap)
 
-        Threshold(mass, 0, nResizedW, nResizedH)
+        Threshold(thresholdMap, 0, nResizedW, nResizedH)
 
         ProgressLabel.Text = "Auto-Aligning"
         ProgressLabel.Invalidate()
 
-        Dim grayHeight3, grayWidth3 As Integer
         Dim pos As Long
         Dim shiftX, shiftY As Double
-        Dim DiffMap As Integer
-        Dim iDiffMap(,,) As Double
-        Dim layer, grayWidth, grayHeight As Integer
-        Dim NumEdges, MaxBitDiff As Double
+        Dim blockSize As Integer
+        Dim blockMap(,,) As Double
+        Dim layer As Integer
+        Dim diffCount, minDiffCount As Double
         Dim iXOffset, iYOffset As Integer
         Dim edgeX, edgeY As Integer
         Dim RefXOffset, RefYOffset As Integer
-        Dim grayWidth2, grayHeight2 As Integer
-        Dim iSubDiffMap(,,) As Double
-        Dim subLayer, grayWidth4, grayHeight4, subX, subY As Integer
-        Dim MaskEdges, MaxMask As Double
+        Dim quadX, quadY As Integer
+        Dim subBlockMap(,,) As Double
+        Dim subLayer, cellX, cellY, subX, subY As Integer
+        Dim subDiffCount, minSubDiffCount As Double
         Dim iSubXOffset, iSubYOffset As Integer
         Dim subEdgeX, subEdgeY As Integer
 
@@ -112,62 +105,62 @@ Partial Public Class Form1
 
                 LockBitmap(HDRFiles(aCount).ResizedBitmap)
 
-                For grayHeight3 = 0 To nResizedH - 1
-                    pos = grayHeight3 * nBytes
-                    For grayWidth3 = 0 To nResizedW - 1
-                        mass(1, grayWidth3, grayHeight3) = ((g_PixBytes(pos + 2) * 54) + (g_PixBytes(pos + 1) * 183) + (g_PixBytes(pos) * 19)) / 256 / 256
+                For grayY = 0 To nResizedH - 1
+                    pos = grayY * nBytes
+                    For grayX = 0 To nResizedW - 1
+                        thresholdMap(1, grayX, grayY) = ((g_PixBytes(pos + 2) * 54) + (g_PixBytes(pos + 1) * 183) + (g_PixBytes(pos) * 19)) / 256 / 256
                         pos += 3
-                    Next grayWidth3
-                Next grayHeight3
+                    Next grayX
+                Next grayY
                 UnlockBitmap(HDRFiles(aCount).ResizedBitmap)
 
-                Threshold(mass, 1, nResizedW, nResizedH)
+                Threshold(thresholdMap, 1, nResizedW, nResizedH)
 
                 shiftX = 0
                 shiftY = 0
 
                 ' Coarse-to-fine block sizes are 16, 8, 4, 2, 1. CInt rounds 0.5 to the even
                 ' number 0, so the loop ends after size 1.
-                DiffMap = 16
+                blockSize = 16
 
-                While DiffMap > 0
+                While blockSize > 0
 
                     ' The search covers the image minus a 128-pixel margin on each side. For
                     ' example, width 800 with blocks of 16 gives 544 \ 16 + 1 = 35 cells.
-                    ReDim iDiffMap(2, (nResizedW - 256) \ DiffMap + 1, (nResizedH - 256) \ DiffMap + 1)
+                    ReDim blockMap(2, (nResizedW - 256) \ blockSize + 1, (nResizedH - 256) \ blockSize + 1)
 
                     For layer = 0 To 1
-                        For grayWidth = 0 To nResizedW - 257
-                            For grayHeight = 0 To nResizedH - 257
+                        For grayX = 0 To nResizedW - 257
+                            For grayY = 0 To nResizedH - 257
                                 ' Only layer 1 is shifted. Shifts can reach at most 80 + 8 + 4 + 2
                                 ' + 1 = 95 pixels, which keeps sample positions inside the
-                                ' 128-pixel margin. Dividing by DiffMap squared averages each
+                                ' 128-pixel margin. Dividing by blockSize squared averages each
                                 ' block.
-                                iDiffMap(layer, grayWidth \ DiffMap, grayHeight \ DiffMap) += mass(layer, grayWidth + 128 + layer * shiftX, grayHeight + 128 + layer * shiftY) / DiffMap / DiffMap
-                            Next grayHeight
-                        Next grayWidth
+                                blockMap(layer, grayX \ blockSize, grayY \ blockSize) += thresholdMap(layer, grayX + 128 + layer * shiftX, grayY + 128 + layer * shiftY) / blockSize / blockSize
+                            Next grayY
+                        Next grayX
                     Next layer
 
-                    Threshold(iDiffMap, 0, (nResizedW - 256) \ DiffMap + 1, (nResizedH - 256) \ DiffMap + 1)
-                    Threshold(iDiffMap, 1, (nResizedW - 256) \ DiffMap + 1, (nResizedH - 256) \ DiffMap + 1)
+                    Threshold(blockMap, 0, (nResizedW - 256) \ blockSize + 1, (nResizedH - 256) \ blockSize + 1)
+                    Threshold(blockMap, 1, (nResizedW - 256) \ blockSize + 1, (nResizedH - 256) \ blockSize + 1)
 
                     For xi = -1 To 1
                         For yi = -1 To 1
 
-                            NumEdges = 0
+                            diffCount = 0
                             ' The outer ring of cells is skipped so that edgeX + xi and edgeY + yi
                             ' stay inside the grid for offsets of -1 to 1.
-                            For edgeX = 1 To ((nResizedW - 256) \ DiffMap) - 1
-                                For edgeY = 1 To ((nResizedH - 256) \ DiffMap) - 1
+                            For edgeX = 1 To ((nResizedW - 256) \ blockSize) - 1
+                                For edgeY = 1 To ((nResizedH - 256) \ blockSize) - 1
 
                                     ' Cells equal to 0.5 in either map are not counted; only cells
                                     ' whose values differ add to the count.
-                                    If (iDiffMap(0, edgeX, edgeY) <> 0.5) Then
+                                    If (blockMap(0, edgeX, edgeY) <> 0.5) Then
 
-                                        If (iDiffMap(1, edgeX + xi, edgeY + yi) <> 0.5) Then
+                                        If (blockMap(1, edgeX + xi, edgeY + yi) <> 0.5) Then
 
-                                            If (iDiffMap(0, edgeX, edgeY) <> iDiffMap(1, edgeX + xi, edgeY + yi)) Then
-                                                NumEdges += 1
+                                            If (blockMap(0, edgeX, edgeY) <> blockMap(1, edgeX + xi, edgeY + yi)) Then
+                                                diffCount += 1
                                             End If
                                         End If
                                     End If
@@ -177,8 +170,8 @@ Partial Public Class Form1
                             ' The first candidate (-1, -1) always resets the minimum. Ties keep the
                             ' earlier candidate, except that (0, 0) wins a tie, so content that
                             ' matches equally at every offset is not moved.
-                            If (NumEdges < MaxBitDiff) Or ((xi = -1) AndAlso (yi = -1)) Or ((NumEdges = MaxBitDiff) AndAlso (xi = 0) AndAlso (yi = 0)) Then
-                                MaxBitDiff = NumEdges
+                            If (diffCount < minDiffCount) Or ((xi = -1) AndAlso (yi = -1)) Or ((diffCount = minDiffCount) AndAlso (xi = 0) AndAlso (yi = 0)) Then
+                                minDiffCount = diffCount
                                 iXOffset = xi
                                 iYOffset = yi
                             End If
@@ -188,13 +181,13 @@ Partial Public Class Form1
 
                     ' A cell step becomes a pixel shift; for example -1 at block size 16 gives
                     ' -16.
-                    shiftX += iXOffset * DiffMap
-                    shiftY += iYOffset * DiffMap
+                    shiftX += iXOffset * blockSize
+                    shiftY += iYOffset * blockSize
 
                     ' The search stays at the same scale while it keeps moving. It halves once no
                     ' move is better or a shift passes 64.
                     If (iXOffset = 0 AndAlso iYOffset = 0) Or (Math.Abs(shiftX) > 64) Or (Math.Abs(shiftY) > 64) Then
-                        DiffMap = CInt(DiffMap / 2)
+                        blockSize = CInt(blockSize / 2)
                     End If
                 End While
 
@@ -206,54 +199,54 @@ Partial Public Class Form1
                 ' Each quadrant (left/right, top/bottom) is refined from the global shift using
                 ' blocks of 4, 2 and 1. The result can drift at most 4 + 2 + 1 pixels further, to
                 ' 102, which is still within the margin.
-                For grayWidth2 = 0 To 1
-                    For grayHeight2 = 0 To 1
+                For quadX = 0 To 1
+                    For quadY = 0 To 1
 
-                        DiffMap = 4
+                        blockSize = 4
                         shiftX = RefXOffset
                         shiftY = RefYOffset
-                        While DiffMap > 0
+                        While blockSize > 0
 
-                            ReDim iSubDiffMap(2, (nResizedW \ 2 - 256) \ DiffMap + 1, (nResizedH \ 2 - 256) \ DiffMap + 1)
+                            ReDim subBlockMap(2, (nResizedW \ 2 - 256) \ blockSize + 1, (nResizedH \ 2 - 256) \ blockSize + 1)
 
                             For subLayer = 0 To 1
-                                For grayWidth4 = 0 To ((nResizedW \ 2 - 256) \ DiffMap)
-                                    For grayHeight4 = 0 To ((nResizedH \ 2 - 256) \ DiffMap)
-                                        iSubDiffMap(subLayer, grayWidth4, grayHeight4) = 0
-                                    Next grayHeight4
-                                Next grayWidth4
+                                For cellX = 0 To ((nResizedW \ 2 - 256) \ blockSize)
+                                    For cellY = 0 To ((nResizedH \ 2 - 256) \ blockSize)
+                                        subBlockMap(subLayer, cellX, cellY) = 0
+                                    Next cellY
+                                Next cellX
 
                                 For subX = 0 To nResizedW \ 2 - 257
                                     For subY = 0 To nResizedH \ 2 - 257
-                                        iSubDiffMap(subLayer, subX \ DiffMap, subY \ DiffMap) += mass(subLayer, subX + 128 + subLayer * shiftX + grayWidth2 * nResizedW \ 2, subY + 128 + subLayer * shiftY + grayHeight2 * nResizedH \ 2) / DiffMap / DiffMap
+                                        subBlockMap(subLayer, subX \ blockSize, subY \ blockSize) += thresholdMap(subLayer, subX + 128 + subLayer * shiftX + quadX * nResizedW \ 2, subY + 128 + subLayer * shiftY + quadY * nResizedH \ 2) / blockSize / blockSize
                                     Next subY
                                 Next subX
                             Next subLayer
 
-                            Threshold(iSubDiffMap, 0, (nResizedW \ 2 - 256) \ DiffMap + 1, (nResizedH \ 2 - 256) \ DiffMap + 1)
-                            Threshold(iSubDiffMap, 1, (nResizedW \ 2 - 256) \ DiffMap + 1, (nResizedH \ 2 - 256) \ DiffMap + 1)
+                            Threshold(subBlockMap, 0, (nResizedW \ 2 - 256) \ blockSize + 1, (nResizedH \ 2 - 256) \ blockSize + 1)
+                            Threshold(subBlockMap, 1, (nResizedW \ 2 - 256) \ blockSize + 1, (nResizedH \ 2 - 256) \ blockSize + 1)
 
                             For xi = -1 To 1
                                 For yi = -1 To 1
 
-                                    MaskEdges = 0
-                                    For subEdgeX = 1 To ((nResizedW \ 2 - 256) \ DiffMap) - 1
-                                        For subEdgeY = 1 To ((nResizedH \ 2 - 256) \ DiffMap) - 1
+                                    subDiffCount = 0
+                                    For subEdgeX = 1 To ((nResizedW \ 2 - 256) \ blockSize) - 1
+                                        For subEdgeY = 1 To ((nResizedH \ 2 - 256) \ blockSize) - 1
 
-                                            If Not (iSubDiffMap(0, subEdgeX, subEdgeY) = 0.5) Then
+                                            If Not (subBlockMap(0, subEdgeX, subEdgeY) = 0.5) Then
 
-                                                If Not (iSubDiffMap(1, subEdgeX + xi, subEdgeY + yi) = 0.5) Then
+                                                If Not (subBlockMap(1, subEdgeX + xi, subEdgeY + yi) = 0.5) Then
 
-                                                    If Not (iSubDiffMap(0, subEdgeX, subEdgeY) = iSubDiffMap(1, subEdgeX + xi, subEdgeY + yi)) Then
-                                                        MaskEdges += 1
+                                                    If Not (subBlockMap(0, subEdgeX, subEdgeY) = subBlockMap(1, subEdgeX + xi, subEdgeY + yi)) Then
+                                                        subDiffCount += 1
                                                     End If
                                                 End If
                                             End If
                                         Next subEdgeY
                                     Next subEdgeX
 
-                                    If (MaskEdges < MaxMask) Or ((xi = -1) AndAlso (yi = -1)) Or ((MaskEdges = MaxMask) AndAlso (xi = 0) AndAlso (yi = 0)) Then
-                                        MaxMask = MaskEdges
+                                    If (subDiffCount < minSubDiffCount) Or ((xi = -1) AndAlso (yi = -1)) Or ((subDiffCount = minSubDiffCount) AndAlso (xi = 0) AndAlso (yi = 0)) Then
+                                        minSubDiffCount = subDiffCount
                                         iSubXOffset = xi
                                         iSubYOffset = yi
                                     End If
@@ -262,23 +255,23 @@ Partial Public Class Form1
 
                             ' The chosen step is taken; a perfect match (no differing cells) then
                             ' ends refinement at once.
-                            shiftX += iSubXOffset * DiffMap
-                            shiftY += iSubYOffset * DiffMap
-                            If MaxMask = 0 Then
-                                DiffMap = 0
+                            shiftX += iSubXOffset * blockSize
+                            shiftY += iSubYOffset * blockSize
+                            If minSubDiffCount = 0 Then
+                                blockSize = 0
                             Else
                                 If (iSubXOffset = 0 AndAlso iSubYOffset = 0) Or (Math.Abs(shiftX) > 64) Or (Math.Abs(shiftY) > 64) Then
-                                    DiffMap = CInt(DiffMap / 2)
+                                    blockSize = CInt(blockSize / 2)
                                 End If
                             End If
                         End While
 
                         ' These four shifts per exposure are later interpolated across the image.
-                        HDRFiles(aCount)._subXOffset(grayWidth2, grayHeight2) = shiftX
-                        HDRFiles(aCount)._subYOffset(grayWidth2, grayHeight2) = shiftY
+                        HDRFiles(aCount)._subXOffset(quadX, quadY) = shiftX
+                        HDRFiles(aCount)._subYOffset(quadX, quadY) = shiftY
 
-                    Next grayHeight2
-                Next grayWidth2
+                    Next quadY
+                Next quadX
             End If
         Next aCount
 
@@ -322,19 +315,15 @@ Partial Public Class Form1
         Dim AverageB(nResizedW, nResizedH) As Single
         Dim WeightSum(nResizedW, nResizedH) As Single
 
-        Dim nNewBytes As Long
-        nNewBytes = (3 * nResizedW) : While (nNewBytes Mod 4 <> 0) : nNewBytes += 1 : End While
-
         SizeAllArrays()
 
-        Dim rowOffsets(nResizedH) As Double
-        Dim ftempTable(255) As Object
+        Dim lumWeight(255) As Double
         Dim lum As Integer
 
         For lum = 0 To 255
             ' Mid-tones weigh most. Luminance 0 and 255 both get 0.01 ^ 0.25, about 0.316, and
             ' never zero, so a sample always adds some weight.
-            ftempTable(lum) = (0.5 - 0.49 * Math.Cos(6.283185307 * lum / 255)) ^ 0.25
+            lumWeight(lum) = (0.5 - 0.49 * Math.Cos(6.283185307 * lum / 255)) ^ 0.25
         Next lum
 
         Dim nExposure, x, y As Integer
@@ -377,9 +366,9 @@ Partial Public Class Form1
                         ' giving weight 0.25 at -2 and 0.75 at -1.
                         r1 = 1 - (xGridOffset(0) - Int(xGridOffset(0)))
                         r2 = 1 - (xGridOffset(1) - Int(xGridOffset(1)))
-                        Dim SmallDifference(2, 2) As Double
+                        Dim bilinear(2, 2) As Double
 
-                        SmallDifference(0, 0) = (r1 * r2) : SmallDifference(1, 0) = ((1 - r1) * r2) : SmallDifference(0, 1) = (r1 * (1 - r2)) : SmallDifference(1, 1) = ((1 - r1) * (1 - r2))
+                        bilinear(0, 0) = (r1 * r2) : bilinear(1, 0) = ((1 - r1) * r2) : bilinear(0, 1) = (r1 * (1 - r2)) : bilinear(1, 1) = ((1 - r1) * (1 - r2))
                         For xi = 0 To 1
                             For yi = 0 To 1
                                 ' The min offsets map cropped coordinates back into the uncropped
@@ -394,7 +383,7 @@ Partial Public Class Form1
                                     RGBtoHSL(pixR / 255, pixG / 255, pixB / 255, hue, saturation, aLuminance)
                                     ' Bilinear share times brightness weight. The table index
                                     ' requires aLuminance to lie in 0..1.
-                                    weight = SmallDifference(xi, yi) * ftempTable(CInt(aLuminance * 255))
+                                    weight = bilinear(xi, yi) * lumWeight(CInt(aLuminance * 255))
 
                                     AverageR(x, y) += pixR * weight
                                     AverageG(x, y) += pixG * weight
