@@ -66,21 +66,9 @@ Module SharedFunctions
         Dim B As Integer
         Dim X As Integer
         Dim Y As Integer
-
-        Dim step1 As Integer
-        Dim step2 As Integer
-        Dim step3 As Integer
-        Dim step4 As Integer
-        Dim tempD As Double
-
-        Dim tmp1 As Integer
-        Dim tmp2 As Integer
-        Dim tmp3 As Integer
-        Dim tmpD As Double
-
-        Dim tmp11 As Integer
-        Dim tmp22 As Integer
-        Dim tmp33 As Integer
+        Dim dX As Integer
+        Dim dY As Integer
+        Dim nFactor As Double
 
         ' Every exception is swallowed. One raised before the final DrawImage leaves aBitmap
         ' untouched. For example, an image 20 pixels wide or less makes nWidth zero or negative,
@@ -315,26 +303,26 @@ Module SharedFunctions
                     If sRight <> "" Then
                         aLayer2Graphics.DrawString(sRight, f, Brushes.Black, nRightRight + 1, nYOffset + 1)
                     End If
-                    For step1 = 0 To nWidth - 1
-                        For step2 = 0 To nHeight - 1
+                    For X = 0 To nWidth - 1
+                        For Y = 0 To nHeight - 1
                             ' Any red below 255 counts, so anti-aliased edge pixels in the mask
                             ' spread the shadow as strongly as solid ones.
-                            If aLayer2.GetPixel(step1, step2).R <> 255 Then
-                                For step3 = -3 To 3
-                                    For step4 = -3 To 3
-                                        If step1 + step3 >= 0 And step1 + step3 < nWidth And step2 + step4 >= 0 And step2 + step4 < nHeight Then
+                            If aLayer2.GetPixel(X, Y).R <> 255 Then
+                                For dX = -3 To 3
+                                    For dY = -3 To 3
+                                        If X + dX >= 0 And X + dX < nWidth And Y + dY >= 0 And Y + dY < nHeight Then
                                             ' Only the four corners of the 7x7 neighbourhood are
                                             ' skipped, since |dx*dy| = 9 only at dx, dy = ±3. This
                                             ' gives a rounded spread. Each mask pixel darkens its
                                             ' whole neighbourhood again, so darkening compounds: a
                                             ' pixel reached from 5 mask pixels ends at 0.9^5,
                                             ' about 59% of its value.
-                                            If Math.Abs(step3 * step4) <> 9 Then
-                                                Dim aColor As Color = aWatermarkBmp.GetPixel(step1 + step3, step2 + step4)
-                                                tmp3 = aColor.R
-                                                tmp2 = aColor.G
-                                                tmp1 = aColor.B
-                                                aWatermarkBmp.SetPixel(step1 + step3, step2 + step4, ColorTranslator.FromOle(RGB(tmp3 * 0.9, tmp2 * 0.9, tmp1 * 0.9)))
+                                            If Math.Abs(dX * dY) <> 9 Then
+                                                Dim aColor As Color = aWatermarkBmp.GetPixel(X + dX, Y + dY)
+                                                R = aColor.R
+                                                G = aColor.G
+                                                B = aColor.B
+                                                aWatermarkBmp.SetPixel(X + dX, Y + dY, ColorTranslator.FromOle(RGB(R * 0.9, G * 0.9, B * 0.9)))
                                             End If
                                         End If
                                     Next
@@ -389,22 +377,22 @@ Module SharedFunctions
                     If sRight <> "" Then
                         aLayer2Graphics.DrawString(sRight, f, Brushes.Black, nRightRight + 1, nYOffset + 1)
                     End If
-                    For step1 = 0 To nWidth - 1
-                        For step2 = 0 To nHeight - 1
-                            If aLayer2.GetPixel(step1, step2).R <> 255 Then
-                                For step3 = -3 To 3
-                                    For step4 = -3 To 3
-                                        If step1 + step3 >= 0 And step1 + step3 < nWidth And step2 + step4 >= 0 And step2 + step4 < nHeight Then
+                    For X = 0 To nWidth - 1
+                        For Y = 0 To nHeight - 1
+                            If aLayer2.GetPixel(X, Y).R <> 255 Then
+                                For dX = -3 To 3
+                                    For dY = -3 To 3
+                                        If X + dX >= 0 And X + dX < nWidth And Y + dY >= 0 And Y + dY < nHeight Then
                                             ' This is the same spread as style 4, but each hit
                                             ' moves every channel 10% towards white, so
                                             ' overlapping hits build a light halo. A channel of
                                             ' 100 hit twice becomes 255 - 155 * 0.81, about 129.
-                                            If Math.Abs(step3 * step4) <> 9 Then
-                                                Dim aColor As Color = aWatermarkBmp.GetPixel(step1 + step3, step2 + step4)
-                                                tmp3 = aColor.R
-                                                tmp2 = aColor.G
-                                                tmp1 = aColor.B
-                                                aWatermarkBmp.SetPixel(step1 + step3, step2 + step4, ColorTranslator.FromOle(RGB(255 - (255 - tmp3) * 0.9, 255 - (255 - tmp2) * 0.9, 255 - (255 - tmp1) * 0.9)))
+                                            If Math.Abs(dX * dY) <> 9 Then
+                                                Dim aColor As Color = aWatermarkBmp.GetPixel(X + dX, Y + dY)
+                                                R = aColor.R
+                                                G = aColor.G
+                                                B = aColor.B
+                                                aWatermarkBmp.SetPixel(X + dX, Y + dY, ColorTranslator.FromOle(RGB(255 - (255 - R) * 0.9, 255 - (255 - G) * 0.9, 255 - (255 - B) * 0.9)))
                                             End If
                                         End If
                                     Next
@@ -430,18 +418,18 @@ Module SharedFunctions
                     End If
                     For X = 0 To nWidth - 1
                         For Y = 0 To nHeight - 1
-                            tmpD = aLayer2.GetPixel(X, Y).R()
-                            If tmpD > 0 Then
+                            nFactor = aLayer2.GetPixel(X, Y).R
+                            If nFactor > 0 Then
                                 ' Full mask coverage (255) gives a factor of 0.49, so a channel of
                                 ' 100 lightens to 255 - 155 * 0.49, about 179. Partial coverage
                                 ' lightens less. No coloured text is drawn for styles 7 to 9, so
                                 ' the caption shows only as altered photo.
-                                tmpD = 1 - (tmpD / 500)
+                                nFactor = 1 - (nFactor / 500)
                                 Dim aColor As Color = aWatermarkBmp.GetPixel(X, Y)
-                                tmp3 = aColor.R
-                                tmp2 = aColor.G
-                                tmp1 = aColor.B
-                                aWatermarkBmp.SetPixel(X, Y, ColorTranslator.FromOle(RGB(255 - (255 - tmp3) * tmpD, 255 - (255 - tmp2) * tmpD, 255 - (255 - tmp1) * tmpD)))
+                                R = aColor.R
+                                G = aColor.G
+                                B = aColor.B
+                                aWatermarkBmp.SetPixel(X, Y, ColorTranslator.FromOle(RGB(255 - (255 - R) * nFactor, 255 - (255 - G) * nFactor, 255 - (255 - B) * nFactor)))
                             End If
                         Next
                     Next
@@ -455,18 +443,18 @@ Module SharedFunctions
                     If sRight <> "" Then
                         aLayer2Graphics.DrawString(sRight, f, Brushes.White, nRightRight + 1, nYOffset + 1)
                     End If
-                    For step1 = 0 To nWidth - 1
-                        For step2 = 0 To nHeight - 1
-                            tempD = aLayer2.GetPixel(step1, step2).R
-                            If tempD > 0 Then
+                    For X = 0 To nWidth - 1
+                        For Y = 0 To nHeight - 1
+                            nFactor = aLayer2.GetPixel(X, Y).R
+                            If nFactor > 0 Then
                                 ' This uses the same factor as style 7 but scales towards black:
                                 ' at full coverage a channel of 200 becomes 98.
-                                tempD = 1 - (tempD / 500)
-                                Dim aColor As Color = aWatermarkBmp.GetPixel(step1, step2)
-                                tmp3 = aColor.R
-                                tmp2 = aColor.G
-                                tmp1 = aColor.B
-                                aWatermarkBmp.SetPixel(step1, step2, ColorTranslator.FromOle(RGB(tmp3 * tempD, tmp2 * tempD, tmp1 * tempD)))
+                                nFactor = 1 - (nFactor / 500)
+                                Dim aColor As Color = aWatermarkBmp.GetPixel(X, Y)
+                                R = aColor.R
+                                G = aColor.G
+                                B = aColor.B
+                                aWatermarkBmp.SetPixel(X, Y, ColorTranslator.FromOle(RGB(R * nFactor, G * nFactor, B * nFactor)))
                             End If
                         Next
                     Next
@@ -509,21 +497,21 @@ Module SharedFunctions
                     If sRight <> "" Then
                         aLayer2Graphics.DrawString(sRight, f, Brushes.Black, nRightRight + 1, nYOffset + 1)
                     End If
-                    For step1 = 0 To nWidth - 1
-                        For step2 = 0 To nHeight - 1
-                            tempD = aLayer2.GetPixel(step1, step2).R
-                            If tempD > 0 Then
+                    For X = 0 To nWidth - 1
+                        For Y = 0 To nHeight - 1
+                            nFactor = aLayer2.GetPixel(X, Y).R
+                            If nFactor > 0 Then
                                 ' Dividing by 255 turns fully covered ring pixels pure white.
                                 ' Pixels are read from aCopyOfSection rather than aWatermarkBmp,
                                 ' so this pass does not compound with earlier changes. The text
                                 ' pass below also reads the untouched copy and overwrites any ring
                                 ' pixels it shares.
-                                tempD = 1 - (tempD / 255)
-                                Dim aColor As Color = aCopyOfSection.GetPixel(step1, step2)
-                                tmp11 = aColor.R
-                                tmp22 = aColor.G
-                                tmp33 = aColor.B
-                                aWatermarkBmp.SetPixel(step1, step2, ColorTranslator.FromOle(RGB(255 - (255 - tmp11) * tempD, 255 - (255 - tmp22) * tempD, 255 - (255 - tmp33) * tempD)))
+                                nFactor = 1 - (nFactor / 255)
+                                Dim aColor As Color = aCopyOfSection.GetPixel(X, Y)
+                                R = aColor.R
+                                G = aColor.G
+                                B = aColor.B
+                                aWatermarkBmp.SetPixel(X, Y, ColorTranslator.FromOle(RGB(255 - (255 - R) * nFactor, 255 - (255 - G) * nFactor, 255 - (255 - B) * nFactor)))
                             End If
                         Next
                     Next
@@ -534,18 +522,18 @@ Module SharedFunctions
                     If sRight <> "" Then
                         aLayer2Graphics.DrawString(sRight, f, Brushes.White, nRightRight + 1, nYOffset + 1)
                     End If
-                    For step1 = 0 To nWidth - 1
-                        For step2 = 0 To nHeight - 1
-                            tempD = aLayer2.GetPixel(step1, step2).R
-                            If tempD > 0 Then
+                    For X = 0 To nWidth - 1
+                        For Y = 0 To nHeight - 1
+                            nFactor = aLayer2.GetPixel(X, Y).R
+                            If nFactor > 0 Then
                                 ' The text body is lightened by the 0.49 factor of style 7, inside
                                 ' the white outline.
-                                tempD = 1 - (tempD / 500)
-                                Dim aColor As Color = aCopyOfSection.GetPixel(step1, step2)
-                                tmp11 = aColor.R
-                                tmp22 = aColor.G
-                                tmp33 = aColor.B
-                                aWatermarkBmp.SetPixel(step1, step2, ColorTranslator.FromOle(RGB(255 - (255 - tmp11) * tempD, 255 - (255 - tmp22) * tempD, 255 - (255 - tmp33) * tempD)))
+                                nFactor = 1 - (nFactor / 500)
+                                Dim aColor As Color = aCopyOfSection.GetPixel(X, Y)
+                                R = aColor.R
+                                G = aColor.G
+                                B = aColor.B
+                                aWatermarkBmp.SetPixel(X, Y, ColorTranslator.FromOle(RGB(255 - (255 - R) * nFactor, 255 - (255 - G) * nFactor, 255 - (255 - B) * nFactor)))
                             End If
                         Next
                     Next
