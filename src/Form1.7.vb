@@ -102,9 +102,7 @@ Partial Public Class Form1
                 ' The filter order defines the FilterIndex values that SaveImage reads back to
                 ' choose the format.
                 Dim newFilter As String
-                Dim imageFormat As System.Drawing.Imaging.ImageFormat
 
-                imageFormat = System.Drawing.Imaging.ImageFormat.Jpeg
                 newFilter = "JPEG Files (*.jpg)|*.jpg|PNG Files (*.png)|*.png|GIF Files (*.gif)|*.gif|48-bit TIFF Files (*.tiff)|*.tiff"
 
                 If JpegOption.Checked Then
@@ -113,25 +111,21 @@ Partial Public Class Form1
                     sNewFilename = Replace(sNewFilename, "<ext>", "jpg", , , CompareMethod.Text)
                     SaveFileDialog1.Filter = newFilter
                     SaveFileDialog1.FilterIndex = 1
-                    imageFormat = System.Drawing.Imaging.ImageFormat.Jpeg
                 ElseIf PngOption.Checked Then
                     sNewFilename = Replace(sNewFilename, "<EXT>", "PNG", , , CompareMethod.Text)
                     sNewFilename = Replace(sNewFilename, "<ext>", "png", , , CompareMethod.Text)
                     SaveFileDialog1.Filter = newFilter
                     SaveFileDialog1.FilterIndex = 2
-                    imageFormat = System.Drawing.Imaging.ImageFormat.Png
                 ElseIf TiffOption.Checked Then
                     sNewFilename = Replace(sNewFilename, "<EXT>", "TIFF", , , CompareMethod.Text)
                     sNewFilename = Replace(sNewFilename, "<ext>", "tiff", , , CompareMethod.Text)
                     SaveFileDialog1.Filter = newFilter
                     SaveFileDialog1.FilterIndex = 4
-                    imageFormat = System.Drawing.Imaging.ImageFormat.Tiff
                 Else
                     sNewFilename = Replace(sNewFilename, "<EXT>", "GIF", , , CompareMethod.Text)
                     sNewFilename = Replace(sNewFilename, "<ext>", "gif", , , CompareMethod.Text)
                     SaveFileDialog1.Filter = newFilter
                     SaveFileDialog1.FilterIndex = 3
-                    imageFormat = System.Drawing.Imaging.ImageFormat.Gif
                 End If
 
                 If SaveImage(sNewFilename, sNewThumbFilename) Then
@@ -225,21 +219,21 @@ Partial Public Class Form1
 
             ' Two copies are made at the save size with different interpolation, and they are
             ' blended below.
-            Dim aNewBitmap2 As Bitmap = New Bitmap(nSaveW, nSaveH, Imaging.PixelFormat.Format24bppRgb)
+            Dim aBicubicBitmap As Bitmap = New Bitmap(nSaveW, nSaveH, Imaging.PixelFormat.Format24bppRgb)
 
-            Dim NewGrfx2 As Graphics
-            NewGrfx2 = Graphics.FromImage(aNewBitmap2)
-            NewGrfx2.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
-            NewGrfx2.DrawImage(aNewBitmap, New Rectangle(0, 0, nSaveW, nSaveH), 0, 0, aOriginalBitmap.Width, aOriginalBitmap.Height, GraphicsUnit.Pixel, myImageAttributes)
-            NewGrfx2.Dispose()
+            Dim aBicubicGraphics As Graphics
+            aBicubicGraphics = Graphics.FromImage(aBicubicBitmap)
+            aBicubicGraphics.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
+            aBicubicGraphics.DrawImage(aNewBitmap, New Rectangle(0, 0, nSaveW, nSaveH), 0, 0, aOriginalBitmap.Width, aOriginalBitmap.Height, GraphicsUnit.Pixel, myImageAttributes)
+            aBicubicGraphics.Dispose()
 
-            Dim aNewBitmap3 As Bitmap = New Bitmap(nSaveW, nSaveH, Imaging.PixelFormat.Format24bppRgb)
+            Dim aBilinearBitmap As Bitmap = New Bitmap(nSaveW, nSaveH, Imaging.PixelFormat.Format24bppRgb)
 
-            Dim NewGrfx3 As Graphics
-            NewGrfx3 = Graphics.FromImage(aNewBitmap3)
-            NewGrfx3.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBilinear
-            NewGrfx3.DrawImage(aNewBitmap, New Rectangle(0, 0, nSaveW, nSaveH), 0, 0, aOriginalBitmap.Width, aOriginalBitmap.Height, GraphicsUnit.Pixel, myImageAttributes)
-            NewGrfx3.Dispose()
+            Dim aBilinearGraphics As Graphics
+            aBilinearGraphics = Graphics.FromImage(aBilinearBitmap)
+            aBilinearGraphics.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBilinear
+            aBilinearGraphics.DrawImage(aNewBitmap, New Rectangle(0, 0, nSaveW, nSaveH), 0, 0, aOriginalBitmap.Width, aOriginalBitmap.Height, GraphicsUnit.Pixel, myImageAttributes)
+            aBilinearGraphics.Dispose()
 
             ' Blend weight between the bicubic and bilinear copies. For example, nSaveW 800 and
             ' nResizedW 1000 give q = 0.2, so 20% bicubic and, after q = 1 - q, 80% bilinear.
@@ -252,75 +246,74 @@ Partial Public Class Form1
 
             Dim i As Long  ' Pointer into Bitmap data
             Dim j As Long  ' Seperate pointer into Bitmap data
-            Dim W As Integer  ' Used to count columns through Bitmap
-            Dim X As Integer  ' Used to count percentage completed
-            Dim Y As Integer  ' Used to count percentage complete
-            Dim L As Long ' Used to calculate padding value
+            Dim X As Integer  ' Used to count columns through Bitmap
+            Dim Y As Integer  ' Used to count rows through Bitmap
+            Dim nStride As Long ' Row length in bytes, padding included
 
             ' Stride of one 24bpp row rounded up to a multiple of four. For example, width 1001
             ' gives 3003 bytes, padded to 3004.
-            L = nSaveW * 3
+            nStride = nSaveW * 3
             'Byte sized images (RGB = 3 byte)
             'Bitmap is padded to multiple of four each line
-            Do While L Mod 4 <> 0
-                L = L + 1
+            Do While nStride Mod 4 <> 0
+                nStride = nStride + 1
             Loop
 
-            LockBitmap(aNewBitmap2)
+            LockBitmap(aBicubicBitmap)
 
-            For X = 0 To nSaveH - 1
-                i = X * L
-                For Y = 0 To nSaveW - 1
+            For Y = 0 To nSaveH - 1
+                i = Y * nStride
+                For X = 0 To nSaveW - 1
                     ' 24bpp rows are stored blue, green, red, so red is at offset 2 and blue at
                     ' offset 0.
-                    aR2(Y, X) = g_PixBytes(i + 2) * q ' Save the current red pixel value
-                    aG2(Y, X) = g_PixBytes(i + 1) * q ' Save the current green pixel value
-                    aB2(Y, X) = g_PixBytes(i) * q ' Save the current blue pixel value
+                    aR2(X, Y) = g_PixBytes(i + 2) * q ' Save the current red pixel value
+                    aG2(X, Y) = g_PixBytes(i + 1) * q ' Save the current green pixel value
+                    aB2(X, Y) = g_PixBytes(i) * q ' Save the current blue pixel value
                     i = i + 3 ' Move pointer to next pixel
-                Next Y
-            Next X
+                Next X
+            Next Y
 
-            UnlockBitmap(aNewBitmap2)
+            UnlockBitmap(aBicubicBitmap)
 
             q = 1 - q
 
-            LockBitmap(aNewBitmap3)
+            LockBitmap(aBilinearBitmap)
 
-            For X = 0 To nSaveH - 1
-                j = X * L
-                For W = 0 To nSaveW - 1
-                    aR2(W, X) = aR2(W, X) + (g_PixBytes(j + 2) * q) ' Save the current red pixel value
-                    aG2(W, X) = aG2(W, X) + (g_PixBytes(j + 1) * q) ' Save the current green pixel value
-                    aB2(W, X) = aB2(W, X) + (g_PixBytes(j) * q) ' Save the current blue pixel value
+            For Y = 0 To nSaveH - 1
+                j = Y * nStride
+                For X = 0 To nSaveW - 1
+                    aR2(X, Y) = aR2(X, Y) + (g_PixBytes(j + 2) * q) ' Save the current red pixel value
+                    aG2(X, Y) = aG2(X, Y) + (g_PixBytes(j + 1) * q) ' Save the current green pixel value
+                    aB2(X, Y) = aB2(X, Y) + (g_PixBytes(j) * q) ' Save the current blue pixel value
                     j = j + 3
-                Next W
-            Next X
+                Next X
+            Next Y
 
-            UnlockBitmap(aNewBitmap3)
+            UnlockBitmap(aBilinearBitmap)
 
-            aNewBitmap2.Dispose()
-            aNewBitmap3.Dispose()
+            aBicubicBitmap.Dispose()
+            aBilinearBitmap.Dispose()
             System.GC.Collect()
 
             If aSaveBitmap IsNot Nothing Then aSaveBitmap.Dispose()
             ' aSaveBitmap has the same width and format as the blended copies, so the same stride
-            ' L applies.
+            ' nStride applies.
             aSaveBitmap = New Bitmap(nSaveW, nSaveH, Imaging.PixelFormat.Format24bppRgb)
             LockBitmap(aSaveBitmap)
 
             'lock bitmap
-            For X = 0 To nSaveH - 1
-                i = X * L
+            For Y = 0 To nSaveH - 1
+                i = Y * nStride
 
-                For Y = 0 To nSaveW - 1
+                For X = 0 To nSaveW - 1
                     ' Both weights sum to 1, so each blended channel stays within 0 to 255 before
                     ' CByte rounds it.
-                    g_PixBytes(i + 2) = CByte(aR2(Y, X)) ' Set the current red pixel value
-                    g_PixBytes(i + 1) = CByte(aG2(Y, X)) ' Set the current green pixel value
-                    g_PixBytes(i) = CByte(aB2(Y, X)) ' Set the current blue pixel value
+                    g_PixBytes(i + 2) = CByte(aR2(X, Y)) ' Set the current red pixel value
+                    g_PixBytes(i + 1) = CByte(aG2(X, Y)) ' Set the current green pixel value
+                    g_PixBytes(i) = CByte(aB2(X, Y)) ' Set the current blue pixel value
                     i = i + 3 ' Move pointer to next pixel
-                Next Y
-            Next X
+                Next X
+            Next Y
 
             'unlock bitmap
             UnlockBitmap(aSaveBitmap)
@@ -330,15 +323,15 @@ Partial Public Class Form1
             System.GC.Collect()
 
             'Mark - Option: Add Watermark first
-            Dim tWM As String = ""
+            Dim sLeftText As String = ""
             ' A watermark side that is not checked passes an empty string.
-            If AdvancedOptions.WMLeft.Checked Then tWM = AdvancedOptions.WMTextLeft.Text
-            Dim uWM As String = ""
-            If AdvancedOptions.WMRight.Checked Then uWM = AdvancedOptions.WMTextRight.Text
+            If AdvancedOptions.WMLeft.Checked Then sLeftText = AdvancedOptions.WMTextLeft.Text
+            Dim sRightText As String = ""
+            If AdvancedOptions.WMRight.Checked Then sRightText = AdvancedOptions.WMTextRight.Text
 
             ' Watermarks are applied after resizing, so their size is in output pixels.
-            AddWatermark(LeftWatermarkType, aSaveBitmap, tWM, "", LeftWatermarkBrush, LeftWatermarkFont, LeftWatermarkBmp, Nothing)
-            AddWatermark(RightWatermarkType, aSaveBitmap, "", uWM, RightWatermarkBrush, RightWatermarkFont, Nothing, RightWatermarkBmp)
+            AddWatermark(LeftWatermarkType, aSaveBitmap, sLeftText, "", LeftWatermarkBrush, LeftWatermarkFont, LeftWatermarkBmp, Nothing)
+            AddWatermark(RightWatermarkType, aSaveBitmap, "", sRightText, RightWatermarkBrush, RightWatermarkFont, Nothing, RightWatermarkBmp)
 
             ' This format is used only for PNG and GIF. JPEG and TIFF take their own branches.
             Dim ImageFormat As Imaging.ImageFormat = Imaging.ImageFormat.Jpeg
@@ -532,7 +525,7 @@ Partial Public Class Form1
     Private Sub Save()
         Dim sNewFilename As String
         Dim newFilter As String
-        Dim myStringReturned As DialogResult
+        Dim aResult As DialogResult
 
         If HDRFiles.Count = 0 Then
             MsgBox("You must load an image first")
@@ -578,8 +571,8 @@ Partial Public Class Form1
         sNewFilename = Mid(sNewFilename, Len(sDirectory) + 1)
         SaveFileDialog1.InitialDirectory = sDirectory
         SaveFileDialog1.FileName = sNewFilename
-        myStringReturned = SaveFileDialog1.ShowDialog
-        If myStringReturned = DialogResult.OK Then
+        aResult = SaveFileDialog1.ShowDialog
+        If aResult = DialogResult.OK Then
             sNewFilename = SaveFileDialog1.FileName
             If SaveImage(sNewFilename, sNewThumbFilename) Then HDRFiles(0).Saved = True
         End If
