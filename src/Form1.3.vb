@@ -526,7 +526,7 @@ Partial Public Class Form1
             nSize = 0
             nTags = 8
             For Each pItem In aOriginalBitmap.PropertyItems
-                If pItem.Id <> 256 AndAlso pItem.Id <> 257 AndAlso pItem.Id <> 258 AndAlso pItem.Id <> 259 AndAlso pItem.Id <> 262 AndAlso pItem.Id <> 273 AndAlso pItem.Id <> 277 AndAlso pItem.Id <> 278 Then
+                If pItem.Id <> TiffTag.ImageWidth AndAlso pItem.Id <> TiffTag.ImageLength AndAlso pItem.Id <> TiffTag.BitsPerSample AndAlso pItem.Id <> TiffTag.Compression AndAlso pItem.Id <> TiffTag.PhotometricInterpretation AndAlso pItem.Id <> TiffTag.StripOffsets AndAlso pItem.Id <> TiffTag.SamplesPerPixel AndAlso pItem.Id <> TiffTag.RowsPerStrip Then
                     nTags += 1
                 End If
             Next
@@ -555,7 +555,7 @@ Partial Public Class Form1
             PutUShort(9)
 
             'ImageWidth
-            PutUShort(256)
+            PutUShort(TiffTag.ImageWidth)
             ' Type 3 is SHORT. With a count of 1 the value sits in the first 2 bytes of the 4-byte
             ' field, and the second PutUShort pads it. Width and height must fit in 65535.
             PutUShort(3)
@@ -564,21 +564,21 @@ Partial Public Class Form1
             PutUShort(0)
 
             'ImageLength
-            PutUShort(257)
+            PutUShort(TiffTag.ImageLength)
             PutUShort(3)
             PutULong(1)
             PutUShort(CUShort(nSaveH))
             PutUShort(0)
 
             'BitsPerSample
-            PutUShort(258)
+            PutUShort(TiffTag.BitsPerSample)
             PutUShort(3)
             PutULong(3)
             ' Written at offset 42, so 42 + 80 = 122, where the three 16s go.
             PutULong(CULng(nPointer + 80))
 
             'Compression
-            PutUShort(259)
+            PutUShort(TiffTag.Compression)
             PutUShort(3)
             PutULong(1)
             ' 1 means no compression.
@@ -586,7 +586,7 @@ Partial Public Class Form1
             PutUShort(0)
 
             'PhotometricInterpretation
-            PutUShort(262)
+            PutUShort(TiffTag.PhotometricInterpretation)
             PutUShort(3)
             PutULong(1)
             ' 2 means RGB.
@@ -594,7 +594,7 @@ Partial Public Class Form1
             PutUShort(0)
 
             'StripOffsets
-            PutUShort(273)
+            PutUShort(TiffTag.StripOffsets)
             ' Type 4 is LONG: one 4-byte offset per row.
             PutUShort(4)
             PutULong(CULng(nSaveH))
@@ -602,21 +602,21 @@ Partial Public Class Form1
             PutULong(CULng(nPointer + 50))
 
             'SamplesPerPixel
-            PutUShort(277)
+            PutUShort(TiffTag.SamplesPerPixel)
             PutUShort(3)
             PutULong(1)
             PutUShort(3)
             PutUShort(0)
 
             'RowsPerStrip
-            PutUShort(278)
+            PutUShort(TiffTag.RowsPerStrip)
             PutUShort(3)
             PutULong(1)
             PutUShort(1)
             PutUShort(0)
 
             'StripByteCounts
-            PutUShort(279)
+            PutUShort(TiffTag.StripByteCounts)
             PutUShort(4)
             PutULong(CULng(nSaveH))
             ' Written at offset 114: the counts follow the offset table at 128.
