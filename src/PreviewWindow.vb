@@ -110,19 +110,19 @@ Public Class PreviewWindow
         Dim F As Double = Math.Min(Form1.nPreviewW / Form1.nResizedW, Form1.nPreviewH / Form1.nResizedH)
         ' The frame is nPreviewW * F wide, centred on the mouse and held inside the drawn image.
         ' E.g. 200x200 box, 1000x500 image: F 0.2, frame 40 px, x1 in 0..159, y1 in 50..109.
-        x1 = CType(capInt(CType(x - (Form1.nPreviewW / 2) * F, Int32), CType((Form1.nPreviewW - w) \ 2, Int32), CType(Form1.nPreviewW * (1 - F) - 1 - (Form1.nPreviewW - w) \ 2, Int32)), UInt16)
+        x1 = CType(capInt(CType(x - (Form1.nPreviewW / 2) * F, Int32), (Form1.nPreviewW - w) \ 2, CType(Form1.nPreviewW * (1 - F) - 1 - (Form1.nPreviewW - w) \ 2, Int32)), UInt16)
         x2 = CType(capInt(CType(x + (Form1.nPreviewW / 2) * F, Int32), CType((Form1.nPreviewW - w) \ 2 + Form1.nPreviewW * F, Int32), Form1.nPreviewW - 1 - (Form1.nPreviewW - w) \ 2), UInt16)
 
-        y1 = CType(capInt(CType(y - (Form1.nPreviewH / 2) * F, Int32), CType((Form1.nPreviewH - h) \ 2, Int32), CType(Form1.nPreviewH * (1 - F) - 1 - (Form1.nPreviewH - h) \ 2, Int32)), UInt16)
+        y1 = CType(capInt(CType(y - (Form1.nPreviewH / 2) * F, Int32), (Form1.nPreviewH - h) \ 2, CType(Form1.nPreviewH * (1 - F) - 1 - (Form1.nPreviewH - h) \ 2, Int32)), UInt16)
         y2 = CType(capInt(CType(y + (Form1.nPreviewH / 2) * F, Int32), CType((Form1.nPreviewH - h) \ 2 + Form1.nPreviewH * F, Int32), Form1.nPreviewH - 1 - (Form1.nPreviewH - h) \ 2), UInt16)
         ' x0 and y0 are set here, not on mouse-up, so the area copied is the frame last painted.
         ' They are offsets from the top-left of the drawn image.
         x0 = CType(x1 - (Form1.nPreviewW - w) \ 2, UInt16)
         y0 = CType(y1 - (Form1.nPreviewH - h) \ 2, UInt16)
-        e.Graphics.DrawLine(myPen, CType(x1, Int32), CType(y1, Int32), CType(x2, Int32), CType(y1, Int32))
-        e.Graphics.DrawLine(myPen, CType(x2, Int32), CType(y1, Int32), CType(x2, Int32), CType(y2, Int32))
-        e.Graphics.DrawLine(myPen, CType(x2, Int32), CType(y2, Int32), CType(x1, Int32), CType(y2, Int32))
-        e.Graphics.DrawLine(myPen, CType(x1, Int32), CType(y2, Int32), CType(x1, Int32), CType(y1, Int32))
+        e.Graphics.DrawLine(myPen, x1, y1, x2, y1)
+        e.Graphics.DrawLine(myPen, x2, y1, x2, y2)
+        e.Graphics.DrawLine(myPen, x2, y2, x1, y2)
+        e.Graphics.DrawLine(myPen, x1, y2, x1, y1)
         myPen.Dispose()
     End Sub
 End Class
