@@ -321,7 +321,7 @@ Partial Public Class Form1
 
         If HDRFiles.Count > 1 Then HDRIButton.Enabled = Not bValue Else HDRIButton.Enabled = False
         SaveButton.Enabled = Not bValue
-        JpegOption.Enabled = Not bValue : PngOption.Enabled = Not bValue : TiffOption.Enabled = Not bValue : Tiff48Lbl.Enabled = Not bValue : FMT4.Enabled = Not bValue
+        JpegOption.Enabled = Not bValue : PngOption.Enabled = Not bValue : TiffOption.Enabled = Not bValue : Tiff48Lbl.Enabled = Not bValue : GifOption.Enabled = Not bValue
         If bFullProcessed = False AndAlso HDRFiles.Count = 1 Then bValue = True
 
         ' Errors from Refresh are ignored.

@@ -36,7 +36,7 @@ Partial Class Form1
         Me.IntroBox = New System.Windows.Forms.RichTextBox()
         Me.ContrastLbl = New System.Windows.Forms.Label()
         Me.SatLbl = New System.Windows.Forms.Label()
-        Me.FMT4 = New System.Windows.Forms.RadioButton()
+        Me.GifOption = New System.Windows.Forms.RadioButton()
         Me.TiffOption = New System.Windows.Forms.RadioButton()
         Me.PngOption = New System.Windows.Forms.RadioButton()
         Me.JpegOption = New System.Windows.Forms.RadioButton()
@@ -207,19 +207,19 @@ Partial Class Form1
         Me.SatLbl.TabIndex = 52
         Me.SatLbl.Text = "Colour"
         '
-        'FMT4
+        'GifOption
         '
-        Me.FMT4.AutoSize = True
-        Me.FMT4.CheckAlign = System.Drawing.ContentAlignment.MiddleRight
-        Me.FMT4.Enabled = False
-        Me.FMT4.Font = New System.Drawing.Font("Trebuchet MS", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.FMT4.Location = New System.Drawing.Point(5, 27)
-        Me.FMT4.Name = "FMT4"
-        Me.FMT4.Size = New System.Drawing.Size(43, 20)
-        Me.FMT4.TabIndex = 16
-        Me.FMT4.TabStop = True
-        Me.FMT4.Text = "GIF"
-        Me.FMT4.UseVisualStyleBackColor = True
+        Me.GifOption.AutoSize = True
+        Me.GifOption.CheckAlign = System.Drawing.ContentAlignment.MiddleRight
+        Me.GifOption.Enabled = False
+        Me.GifOption.Font = New System.Drawing.Font("Trebuchet MS", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.GifOption.Location = New System.Drawing.Point(5, 27)
+        Me.GifOption.Name = "GifOption"
+        Me.GifOption.Size = New System.Drawing.Size(43, 20)
+        Me.GifOption.TabIndex = 16
+        Me.GifOption.TabStop = True
+        Me.GifOption.Text = "GIF"
+        Me.GifOption.UseVisualStyleBackColor = True
         '
         'TiffOption
         '
@@ -266,7 +266,7 @@ Partial Class Form1
         'Panel9
         '
         Me.Panel9.Controls.Add(Me.Tiff48Lbl)
-        Me.Panel9.Controls.Add(Me.FMT4)
+        Me.Panel9.Controls.Add(Me.GifOption)
         Me.Panel9.Controls.Add(Me.JpegOption)
         Me.Panel9.Controls.Add(Me.TiffOption)
         Me.Panel9.Controls.Add(Me.PngOption)

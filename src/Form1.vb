@@ -19,7 +19,7 @@ Partial Public Class Form1
     Friend WithEvents IntroBox As System.Windows.Forms.RichTextBox
     Friend WithEvents ContrastLbl As System.Windows.Forms.Label
     Friend WithEvents SatLbl As System.Windows.Forms.Label
-    Friend WithEvents FMT4 As System.Windows.Forms.RadioButton
+    Friend WithEvents GifOption As System.Windows.Forms.RadioButton
     Friend WithEvents TiffOption As System.Windows.Forms.RadioButton
     Friend WithEvents PngOption As System.Windows.Forms.RadioButton
     Friend WithEvents JpegOption As System.Windows.Forms.RadioButton
