@@ -253,7 +253,6 @@ Partial Public Class Form1
             Dim aProp As System.Drawing.Imaging.PropertyItem
             Dim f1 As Short
             Dim f2 As Short
-            Dim nDash As Integer
             aProp = aOriginalBitmap.GetPropertyItem(34855) 'Get the ISO
             Item.ISO = BitConverter.ToUInt16(aProp.Value, 0)
             aProp = aOriginalBitmap.GetPropertyItem(37380) 'Get the EC
@@ -266,14 +265,13 @@ Partial Public Class Form1
             Item.f = BitConverter.ToInt16(aProp.Value, 0) / BitConverter.ToInt16(aProp.Value, 4) 'Getting the fstop
             aProp = aOriginalBitmap.GetPropertyItem(33434) 'Get the shutter speed
             f1 = BitConverter.ToInt16(aProp.Value, 0) 'Get the numerator part of the shutter speed
-            nDash = f1.ToString
             f2 = BitConverter.ToInt16(aProp.Value, 4) 'Get the denominator part of the shutter speed
             ' A denominator of 1 shows whole seconds, so 2/1 becomes "2". Otherwise the value is
             ' shown as one over denominator/numerator, so 10/2500 becomes "1/250".
             If f2 = 1 Then 'Omitting zero speeds and the like (eg 1/1)
-                Item.shutter = nDash.ToString
+                Item.shutter = f1.ToString
             Else
-                Item.shutter = "1/" & (f2 / nDash).ToString
+                Item.shutter = "1/" & (f2 / f1).ToString
             End If
             GoTo GOOD
 NEF:        Item.ISO = 0 'We got to this spot with either a NEF file or a regular photo file that does not have EXIF info

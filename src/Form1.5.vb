@@ -569,7 +569,7 @@ ContinueProcessing:
         S = GetUByte()
         I = GetUByte()
 
-        If (S = &HFF And I = &HD8) Then
+        If (S = &HFF And I = JpegMarker.M_SOI) Then
             dcPtr.restartInterval = 0
             Return True
         Else
@@ -917,10 +917,10 @@ ContinueProcessing:
         ReDim nList(InputData(CurrentData).PixCount)
         ReDim nPosition(InputData(CurrentData).PixCount)
 
-        Parallel.For(0, nArraySize + 1, Sub(i As Integer) 'grab myPixel, keeping the room the list had and starting it empty
-                                            Dim myPixel As Integer = PixelLists(i).Length
-                                            ReDim PixelLists(i).Pixels(myPixel)
-                                            PixelLists(i).ListEnd = myPixel : PixelLists(i).Length = 0
+        Parallel.For(0, nArraySize + 1, Sub(i As Integer) 'keeping the room the list had and starting it empty
+                                            Dim nLength As Integer = PixelLists(i).Length
+                                            ReDim PixelLists(i).Pixels(nLength)
+                                            PixelLists(i).ListEnd = nLength : PixelLists(i).Length = 0
                                         End Sub)
         For nIndex = 0 To InputData(CurrentData).PixCount - 1
             bDone(nIndex) = False
@@ -969,10 +969,10 @@ ContinueProcessing:
         GC.Collect()
         ProgressLabel.Text = "Mapping highlights"
         ProgressLabel.Invalidate()
-        Parallel.For(0, nArraySize + 1, Sub(i As Integer) 'grab myPixel, keeping the room the list had and starting it empty
-                                            Dim myPixel As Integer = PixelLists(i).Length
-                                            ReDim PixelLists(i).Pixels(myPixel)
-                                            PixelLists(i).ListEnd = myPixel : PixelLists(i).Length = 0
+        Parallel.For(0, nArraySize + 1, Sub(i As Integer) 'keeping the room the list had and starting it empty
+                                            Dim nLength As Integer = PixelLists(i).Length
+                                            ReDim PixelLists(i).Pixels(nLength)
+                                            PixelLists(i).ListEnd = nLength : PixelLists(i).Length = 0
                                         End Sub)
         For nIndex = 0 To InputData(CurrentData).PixCount - 1
             bDone(nIndex) = False

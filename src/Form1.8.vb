@@ -215,15 +215,15 @@ Partial Public Class Form1
             Exit Sub
         End If
         Dim resizeBefore, resizeAfter As String
-        Dim sLeft As String
+        Dim sWatermark As String
         Dim sSmoothing As String
         Dim ThumbResize, sOptions123 As String
-        sLeft = ""
+        sWatermark = ""
         If AdvancedOptions.WMLeft.Checked = True Then
-            sLeft = sLeft & "L"
+            sWatermark = sWatermark & "L"
         End If
         If AdvancedOptions.WMRight.Checked = True Then
-            sLeft = sLeft & "R"
+            sWatermark = sWatermark & "R"
         End If
         SaveSetting("AutoHDR", "User", "Version", SharedFunctions.sVersion)
 
@@ -237,7 +237,7 @@ Partial Public Class Form1
         Else
             SaveSetting("AutoHDR", "User", "CropPreview", "N")
         End If
-        SaveSetting("AutoHDR", "User", "Watermark", sLeft)
+        SaveSetting("AutoHDR", "User", "Watermark", sWatermark)
         SaveSetting("AutoHDR", "User", "WMLeft", AdvancedOptions.WMTextLeft.Text)
         SaveSetting("AutoHDR", "User", "WMRight", AdvancedOptions.WMTextRight.Text)
         SaveSetting("AutoHDR", "User", "StartDir", AdvancedOptions.StartDirectory.Text)
@@ -402,7 +402,7 @@ Partial Public Class Form1
     Private Sub OriginalBox_DragEnter(sender As Object, e As DragEventArgs) Handles OriginalBox.DragEnter
         DragIn(sender, e)
     End Sub
-    Private Sub PictureBox1_DragEnter(sender As Object, e As DragEventArgs) Handles CanvasArea.DragEnter
+    Private Sub CanvasArea_DragEnter(sender As Object, e As DragEventArgs) Handles CanvasArea.DragEnter
         DragIn(sender, e)
     End Sub
     Private Sub IntroBox_DragEnter(sender As Object, e As DragEventArgs) Handles IntroBox.DragEnter
@@ -415,10 +415,9 @@ Partial Public Class Form1
         For Each HDR In HDRFiles
             If HDR.ThumbnailBitmap Is Nothing Then
                 HDR.BuildThumbnail(False)
-                Dim state As Object = Nothing
                 ' This loop runs on a Task thread, so the repaint that shows the new thumbnail is
                 ' queued through SC. SC was created with the form, so it runs on the form's thread.
-                SC.Post(New SendOrPostCallback(AddressOf CanvasArea.Invalidate), state)
+                SC.Post(New SendOrPostCallback(AddressOf CanvasArea.Invalidate), Nothing)
             End If
         Next
         HDR = Nothing
@@ -462,10 +461,10 @@ Partial Public Class Form1
     Private Sub IntroBox_DragDrop(sender As Object, e As DragEventArgs) Handles IntroBox.DragDrop
         Call DropIn(sender, e)
     End Sub
-    Private Sub PictureBox1_DragDrop(sender As Object, e As DragEventArgs) Handles CanvasArea.DragDrop
+    Private Sub CanvasArea_DragDrop(sender As Object, e As DragEventArgs) Handles CanvasArea.DragDrop
         Call DropIn(sender, e)
     End Sub
-    Private Sub OpenButton_Click_1(sender As Object, e As EventArgs) Handles OpenButton.Click
+    Private Sub OpenButton_Click(sender As Object, e As EventArgs) Handles OpenButton.Click
         ' The current list is cleared before the dialog opens, so cancelling leaves no files
         ' loaded.
         ClearFiles(False)

@@ -12,7 +12,7 @@ Partial Public Class Form1
     ''' Draws the size rulers around OriginalBox and the scrolling thumbnail strip. It also sets
     ''' whether UpButton and DownButton are enabled, so each repaint updates scroll availability.
     ''' </summary>
-    Private Sub PictureBox1_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles CanvasArea.Paint
+    Private Sub CanvasArea_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles CanvasArea.Paint
 
         If HDRFiles.Count = 0 Then Exit Sub
 
@@ -227,10 +227,10 @@ Partial Public Class Form1
     ''' </summary>
     Sub AutoPreviewChanged()
 
-        Dim xxx As Integer, yyy As Integer
+        Dim x As Integer, y As Integer
 
-        Dim xxxShift As UInt16
-        Dim yyyShift As UInt16
+        Dim xShift As UInt16
+        Dim yShift As UInt16
         Dim r As UInt16
         Dim g As UInt16
         Dim b As UInt16
@@ -264,23 +264,23 @@ Partial Public Class Form1
 
             ' The crop is centred: (3000 \ 2) - (600 \ 2) = 1200. The shifts are UInt16; the
             ' preview was cut to the resized image above, so they cannot go negative.
-            xxxShift = nResizedW \ 2 - nPreviewW \ 2
-            yyyShift = nResizedH \ 2 - nPreviewH \ 2
-            For xxx = 0 To nPreviewW - 1
-                For yyy = 0 To nPreviewH - 1
+            xShift = nResizedW \ 2 - nPreviewW \ 2
+            yShift = nResizedH \ 2 - nPreviewH \ 2
+            For x = 0 To nPreviewW - 1
+                For y = 0 To nPreviewH - 1
                     ' pixRGB is row-major: index = y * width + x.
-                    With InputData(0).pixRGB((yyyShift + yyy) * nResizedW + xxxShift + xxx)
+                    With InputData(0).pixRGB((yShift + y) * nResizedW + xShift + x)
                         r = .R
                         g = .G
                         b = .B
                     End With
-                    With InputData(1).pixRGB(yyy * nPreviewW + xxx)
+                    With InputData(1).pixRGB(y * nPreviewW + x)
                         .R = r
                         .G = g
                         .B = b
                     End With
-                Next yyy
-            Next xxx
+                Next y
+            Next x
 
             ' Both preview bitmaps start from the same unprocessed crop. bPreviewProcessed is
             ' cleared before PreProcess.
@@ -718,16 +718,16 @@ Partial Public Class Form1
 
     Private Sub PresetBox_DrawItem(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DrawItemEventArgs) Handles PresetBox.DrawItem
 
-        Dim aZero As Bitmap
+        Dim aIcon As Bitmap
 
         ' An index of -1 means there is no item to draw.
         If e.Index = -1 Then Exit Sub
 
         ' PresetIcons needs an image for every item index, or Item throws.
-        aZero = PresetIcons.Images.Item(e.Index)
+        aIcon = PresetIcons.Images.Item(e.Index)
 
         e.Graphics.FillRectangle(Brushes.White, e.Bounds)
-        e.Graphics.DrawImageUnscaled(aZero, e.Bounds.Left + 1, e.Bounds.Top)
+        e.Graphics.DrawImageUnscaled(aIcon, e.Bounds.Left + 1, e.Bounds.Top)
 
         ' "---" entries are drawn as separator lines instead of text.
         If PresetBox.Items.Item(e.Index) = "---" Then

@@ -176,7 +176,7 @@ Public Class Watermarks
         UpdateWatermarks()
     End Sub
 
-    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FontBtn.Click
+    Private Sub FontBtn_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FontBtn.Click
         ' The dialog starts from this side's font; cancelling it changes nothing.
         FontDialog1.Font = If(bLeft, LeftWatermarkFont, RightWatermarkFont)
         If FontDialog1.ShowDialog() <> DialogResult.OK Then Exit Sub
