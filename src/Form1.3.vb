@@ -454,9 +454,9 @@ Partial Public Class Form1
             counter = outY * nResizedW
             For outX = 0 To nResizedW - 1
                 ' Values on a 0..255 scale become 16-bit; 255 * 256 = 65280 fits in a UShort.
-                InputData(0).pixRGB(counter).R = CUShort(AverageR(outX, outY) * 256)
-                InputData(0).pixRGB(counter).G = CUShort(AverageG(outX, outY) * 256)
-                InputData(0).pixRGB(counter).B = CUShort(AverageB(outX, outY) * 256)
+                InputData(0).pixRGB(counter).R = CUShort(AverageR(outX, outY) * nScaleResolution)
+                InputData(0).pixRGB(counter).G = CUShort(AverageG(outX, outY) * nScaleResolution)
+                InputData(0).pixRGB(counter).B = CUShort(AverageB(outX, outY) * nScaleResolution)
                 counter += 1
             Next outX
         Next outY

@@ -292,9 +292,9 @@ Partial Public Class Form1
                 Next
             Else
                 For i = 0 To FullImageData.PixCount - 1
-                    FullImageData.pixRGB(i).R = CUShort(256 * GetUByte())
-                    FullImageData.pixRGB(i).G = CUShort(256 * GetUByte())
-                    FullImageData.pixRGB(i).B = CUShort(256 * GetUByte())
+                    FullImageData.pixRGB(i).R = CUShort(nScaleResolution * GetUByte())
+                    FullImageData.pixRGB(i).G = CUShort(nScaleResolution * GetUByte())
+                    FullImageData.pixRGB(i).B = CUShort(nScaleResolution * GetUByte())
                     If nSamplesPerPixel = 4 Then
                         GetUByte()
                     End If
@@ -574,9 +574,9 @@ Partial Public Class Form1
 
                 For index = 0 To CULng(FullImageData.PixCount - 1)
                     With FullImageData
-                        CameraRGB(0) = .pixRGB(index).R / 256
-                        CameraRGB(1) = .pixRGB(index).G / 256
-                        CameraRGB(2) = .pixRGB(index).B / 256
+                        CameraRGB(0) = .pixRGB(index).R / nScaleResolution
+                        CameraRGB(1) = .pixRGB(index).G / nScaleResolution
+                        CameraRGB(2) = .pixRGB(index).B / nScaleResolution
                     End With
                     XYZD50(0) = CameraRGB(0) * CameraToXYZ(0, 0) + CameraRGB(1) * CameraToXYZ(0, 1) + CameraRGB(2) * CameraToXYZ(0, 2)
                     XYZD50(1) = CameraRGB(0) * CameraToXYZ(1, 0) + CameraRGB(1) * CameraToXYZ(1, 1) + CameraRGB(2) * CameraToXYZ(1, 2)

@@ -125,9 +125,9 @@ Partial Public Class Form1
             nPos = y * g_RowSizeBytes
             For x As Integer = 0 To data.W - 1
                 With data.pixRGB(y * data.W + x)
-                    g_PixBytes(nPos + 2) = .R \ 256
-                    g_PixBytes(nPos + 1) = .G \ 256
-                    g_PixBytes(nPos) = .B \ 256
+                    g_PixBytes(nPos + 2) = .R \ nScaleResolution
+                    g_PixBytes(nPos + 1) = .G \ nScaleResolution
+                    g_PixBytes(nPos) = .B \ nScaleResolution
                 End With
                 nPos += 3
             Next
@@ -151,9 +151,9 @@ Partial Public Class Form1
             nPos = y * g_RowSizeBytes
             For x As Integer = 0 To data.W - 1
                 With data.pixRGB(y * data.W + x)
-                    .R = g_PixBytes(nPos + 2) * 256
-                    .G = g_PixBytes(nPos + 1) * 256
-                    .B = g_PixBytes(nPos) * 256
+                    .R = g_PixBytes(nPos + 2) * nScaleResolution
+                    .G = g_PixBytes(nPos + 1) * nScaleResolution
+                    .B = g_PixBytes(nPos) * nScaleResolution
                 End With
                 nPos += 3
             Next
