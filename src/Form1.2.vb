@@ -31,7 +31,6 @@ Partial Public Class Form1
         '========================================================================================================
         'Show the data in the image box
         Dim aNewGraphic As Graphics
-        Dim myImageAttributes As System.Drawing.Imaging.ImageAttributes
         Dim nMaximumWidth As Integer
         Dim nMaximumHeight As Integer
 
@@ -82,8 +81,6 @@ Partial Public Class Form1
         SizeAllArrays() 'Change the size of the arrays 1 through nChoice to the correct preview or resized size
         '========================================================================================================
         'Now resize the picture and place results in arrangement.
-        myImageAttributes = New System.Drawing.Imaging.ImageAttributes() 'allow for the image to be made repeatable on edges
-        myImageAttributes.SetWrapMode(Drawing2D.WrapMode.TileFlipXY)
         ' The full-size data is resampled into InputData(0) before it is disposed. FullImageData
         ' is left Nothing, so LoadItem creates a fresh one each time.
         ResampleMem(FullImageData, InputData(0))

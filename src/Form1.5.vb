@@ -783,7 +783,7 @@ ContinueProcessing:
 
 #Region "Miscellaneous Scans"
     Public Function GetDirName(ByVal ScanString As String) As String
-        Dim FileString2 As String, lastPosition As Integer
+        Dim sDirName As String, lastPosition As Integer
         Dim Position As Integer
         Position = 1                                                'to start loop
 
@@ -794,9 +794,9 @@ ContinueProcessing:
             Position = Position + 1                                  '  next instr is found at location after this one (starting location of next loop
             lastPosition = Position - 1
         Loop
-        FileString2 = ScanString.Substring(0, lastPosition)
+        sDirName = ScanString.Substring(0, lastPosition)
 
-        Return FileString2
+        Return sDirName
     End Function
 
 #End Region

@@ -217,7 +217,7 @@ Partial Public Class Form1
         Dim resizeBefore, resizeAfter As String
         Dim sWatermark As String
         Dim sSmoothing As String
-        Dim ThumbResize, sOptions123 As String
+        Dim ThumbResize, sFontStyle As String
         sWatermark = ""
         If AdvancedOptions.WMLeft.Checked = True Then
             sWatermark = sWatermark & "L"
@@ -330,23 +330,23 @@ Partial Public Class Form1
         SaveSetting("AutoHDR", "User", "LeftWatermarkBlue", Str(SharedFunctions.LeftWatermarkColour.B))
         SaveSetting("AutoHDR", "User", "LeftWaterMarkFontFamily", SharedFunctions.LeftWatermarkFont.Name)
         SaveSetting("AutoHDR", "User", "LeftWaterMarkFontSize", Str(SharedFunctions.LeftWatermarkFont.SizeInPoints))
-        sOptions123 = ""
+        sFontStyle = ""
         If SharedFunctions.LeftWatermarkFont.Style = FontStyle.Regular Then
-            sOptions123 = sOptions123 & "R"
+            sFontStyle = sFontStyle & "R"
         End If
         If (SharedFunctions.LeftWatermarkFont.Style And FontStyle.Bold) <> 0 Then
-            sOptions123 = sOptions123 & "B"
+            sFontStyle = sFontStyle & "B"
         End If
         If (SharedFunctions.LeftWatermarkFont.Style And FontStyle.Italic) <> 0 Then
-            sOptions123 = sOptions123 & "I"
+            sFontStyle = sFontStyle & "I"
         End If
         If (SharedFunctions.LeftWatermarkFont.Style And FontStyle.Underline) <> 0 Then
-            sOptions123 = sOptions123 & "U"
+            sFontStyle = sFontStyle & "U"
         End If
         If (SharedFunctions.LeftWatermarkFont.Style And FontStyle.Strikeout) <> 0 Then
-            sOptions123 = sOptions123 & "S"
+            sFontStyle = sFontStyle & "S"
         End If
-        SaveSetting("AutoHDR", "User", "LeftWaterMarkFontStyle", sOptions123)
+        SaveSetting("AutoHDR", "User", "LeftWaterMarkFontStyle", sFontStyle)
 
         SaveSetting("AutoHDR", "User", "RightWatermarkType", Str(SharedFunctions.RightWatermarkType))
         SaveSetting("AutoHDR", "User", "RightWatermarkRed", Str(SharedFunctions.RightWatermarkColour.R))
@@ -354,23 +354,23 @@ Partial Public Class Form1
         SaveSetting("AutoHDR", "User", "RightWatermarkBlue", Str(SharedFunctions.RightWatermarkColour.B))
         SaveSetting("AutoHDR", "User", "RightWaterMarkFontFamily", SharedFunctions.RightWatermarkFont.Name)
         SaveSetting("AutoHDR", "User", "RightWaterMarkFontSize", Str(SharedFunctions.RightWatermarkFont.SizeInPoints))
-        sOptions123 = ""
+        sFontStyle = ""
         If SharedFunctions.RightWatermarkFont.Style = FontStyle.Regular Then
-            sOptions123 = sOptions123 & "R"
+            sFontStyle = sFontStyle & "R"
         End If
         If (SharedFunctions.RightWatermarkFont.Style And FontStyle.Bold) <> 0 Then
-            sOptions123 = sOptions123 & "B"
+            sFontStyle = sFontStyle & "B"
         End If
         If (SharedFunctions.RightWatermarkFont.Style And FontStyle.Italic) <> 0 Then
-            sOptions123 = sOptions123 & "I"
+            sFontStyle = sFontStyle & "I"
         End If
         If (SharedFunctions.RightWatermarkFont.Style And FontStyle.Underline) <> 0 Then
-            sOptions123 = sOptions123 & "U"
+            sFontStyle = sFontStyle & "U"
         End If
         If (SharedFunctions.RightWatermarkFont.Style And FontStyle.Strikeout) <> 0 Then
-            sOptions123 = sOptions123 & "S"
+            sFontStyle = sFontStyle & "S"
         End If
-        SaveSetting("AutoHDR", "User", "RightWaterMarkFontStyle", sOptions123)
+        SaveSetting("AutoHDR", "User", "RightWaterMarkFontStyle", sFontStyle)
 
         SaveSetting("AutoHDR", "User", "LeftWatermarkBitmap", SharedFunctions.LeftWatermarkBitmap)
         SaveSetting("AutoHDR", "User", "RightWatermarkBitmap", SharedFunctions.RightWatermarkBitmap)
